@@ -46,4 +46,43 @@ Partial Public Class WELVORAHandler
         End Select
     End Sub
 
+    ''' <summary>
+    ''' Re-checks the Sample_v5 cells whose rules in CheckSample read the edited cell. A sys_loc_code
+    ''' edit also redraws the Location grid when the code is a location of this EDD.
+    ''' </summary>
+    Private Sub Sample_Refresh(ByVal sender As Object, ByVal e As Object, ByVal edp As Object)
+        Select Case e.Cell.Column.Key.ToLower
+            Case "parent_sample_code"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_type_code"))
+            Case "sample_type_code"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_sample_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_matrix_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_loc_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_sample_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_method"))
+            Case "sample_matrix_code"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_type_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("start_depth"))
+            Case "sample_source", "sample_method"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_type_code"))
+            Case "sample_date"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_sample_code"))
+            Case "sys_sample_code"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("parent_sample_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_loc_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_type_code"))
+            Case "sys_loc_code"
+                Dim row As DataRow = Location.Rows.Find(e.Cell.Text)
+                If (row IsNot Nothing) Then
+                    edp.RefreshGrid(edp.mgrds_EDD.Item(Location.TableName), False)
+                End If
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sys_sample_code"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("sample_type_code"))
+            Case "start_depth", "end_depth", "depth_unit"
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("depth_unit"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("start_depth"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("end_depth"))
+        End Select
+    End Sub
+
 End Class

@@ -13,13 +13,6 @@ Partial Public Class WELVORAHandler
 #Region "Error code constants"
 #End Region
 #Region "Other class-level settings"
-    ''' <summary>
-    ''' Filter for VI_TestResultsQC.Select with six placeholders, filled in this order: sample code,
-    ''' method, analysis date, fraction, test type, column number. Callers must double single quotes
-    ''' in each value first.
-    ''' </summary>
-    Private Const TEST_CRITERIA As String = "sys_sample_code = '{0}' AND lab_anl_method_name = '{1}' AND " & _
-                                        "analysis_date = '{2}' AND fraction = '{3}' AND test_type = '{4}' and column_number = '{5}'"
     '
     ' Indicates whether lookup fields are populated in interactive
     ' mode

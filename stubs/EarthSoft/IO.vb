@@ -1,0 +1,150 @@
+' Stand-in for the EDD processor's file loaders (EarthSoft.EDP.IO). Text files are
+' tab-delimited (or comma-delimited and quoted) with a header row of column names; a zip or .edd
+' holds one such text entry a section, named by the section; XML is a DataSet's XML. Workbooks
+' (.xls, .xlsx) and Access databases (.mdb) cannot be read here: their loaders say so.
+' Each loader adds the rows with their values and raises BeforeDataLoad and AfterDataLoad around
+' the load; the checks run in the processor's check pass (EddFormatDefinition.Check).
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Data
+Imports System.Text
+Imports System.Collections.Generic
+
+Namespace EarthSoft.EDP.IO
+
+    Public Class TextFile
+        Public Shared Function LoadFile(ByVal filename As String, ByVal table As EddTable) As Boolean
+            Return LoadFile(filename, table, ControlChars.Tab, Nothing)
+        End Function
+
+        Public Shared Function LoadFile(ByVal filename As String, ByVal table As EddTable, ByVal delimiter As Char, ByVal quote As Char) As Boolean
+            Using reader As New StreamReader(filename)
+                Return Load(reader, table, delimiter, quote)
+            End Using
+        End Function
+
+        Friend Shared Function Load(ByVal reader As TextReader, ByVal table As EddTable, ByVal delimiter As Char, ByVal quote As Char) As Boolean
+            If table Is Nothing Then Return False
+            Dim header() As String = Split(reader.ReadLine, delimiter, quote)
+            table.RaiseBeforeDataLoad()
+            Try
+                Dim line As String = reader.ReadLine
+                While line IsNot Nothing
+                    If line.Trim.Length > 0 Then
+                        Dim values() As String = Split(line, delimiter, quote)
+                        Dim row As DataRow = table.NewRow
+                        For i As Integer = 0 To Math.Min(header.Length, values.Length) - 1
+                            If values(i).Length > 0 Then row(header(i).Trim) = values(i)
+                        Next
+                        table.Rows.Add(row)
+                    End If
+                    line = reader.ReadLine
+                End While
+            Finally
+                table.RaiseAfterDataLoad()
+            End Try
+            Return True
+        End Function
+
+        Private Shared Function Split(ByVal line As String, ByVal delimiter As Char, ByVal quote As Char) As String()
+            If quote = Nothing Then Return line.Split(delimiter)
+            Dim values As New List(Of String)
+            Dim value As New StringBuilder
+            Dim quoted As Boolean = False
+            For i As Integer = 0 To line.Length - 1
+                Dim c As Char = line(i)
+                If c = quote Then
+                    If quoted AndAlso i + 1 < line.Length AndAlso line(i + 1) = quote Then
+                        value.Append(quote)
+                        i += 1
+                    Else
+                        quoted = Not quoted
+                    End If
+                ElseIf c = delimiter AndAlso Not quoted Then
+                    values.Add(value.ToString)
+                    value.Clear()
+                Else
+                    value.Append(c)
+                End If
+            Next
+            values.Add(value.ToString)
+            Return values.ToArray
+        End Function
+
+        ''' <summary>
+        ''' Writes a section as the tab-delimited text this loader reads.
+        ''' </summary>
+        Friend Shared Sub Write(ByVal writer As TextWriter, ByVal table As DataTable)
+            Dim columns As New List(Of DataColumn)
+            For Each column As DataColumn In table.Columns
+                If Not column.AutoIncrement Then columns.Add(column)
+            Next
+            writer.WriteLine(String.Join(ControlChars.Tab, columns.ConvertAll(Function(c) c.ColumnName)))
+            For Each row As DataRow In table.Rows
+                writer.WriteLine(String.Join(ControlChars.Tab, columns.ConvertAll(Function(c) row(c).ToString)))
+            Next
+        End Sub
+    End Class
+
+    Public Class ZipFile
+        Public Shared Function LoadFile(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
+            Using zip As System.IO.Compression.ZipArchive = System.IO.Compression.ZipFile.OpenRead(filename)
+                For Each table As DataTable In efd.Tables
+                    For Each entry As ZipArchiveEntry In zip.Entries
+                        If Path.GetFileNameWithoutExtension(entry.Name) = table.TableName Then
+                            Using reader As New StreamReader(entry.Open)
+                                TextFile.Load(reader, CType(table, EddTable), ControlChars.Tab, Nothing)
+                            End Using
+                        End If
+                    Next
+                Next
+            End Using
+            efd.EddFilename = filename
+            Return True
+        End Function
+    End Class
+
+    Public Class XmlFile
+        Public Shared Function LoadFile(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
+            Dim data As New DataSet
+            data.ReadXml(filename)
+            For Each table As DataTable In efd.Tables
+                If Not data.Tables.Contains(table.TableName) Then Continue For
+                Dim edd As EddTable = CType(table, EddTable)
+                edd.RaiseBeforeDataLoad()
+                Try
+                    For Each source As DataRow In data.Tables(table.TableName).Rows
+                        Dim row As DataRow = table.NewRow
+                        For Each column As DataColumn In source.Table.Columns
+                            If table.Columns.Contains(column.ColumnName) AndAlso Not source.IsNull(column) Then row(column.ColumnName) = source(column)
+                        Next
+                        table.Rows.Add(row)
+                    Next
+                Finally
+                    edd.RaiseAfterDataLoad()
+                End Try
+            Next
+            efd.EddFilename = filename
+            Return True
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Workbooks cannot be read here.
+    ''' </summary>
+    Public Class ExcelFile
+        Public Shared Function LoadWorkbook(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
+            Throw New NotSupportedException("Workbooks (.xls, .xlsx) cannot be read by this stand-in; save the sections as text.")
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Access databases cannot be read here.
+    ''' </summary>
+    Public Class MdbFile
+        Public Shared Function LoadDatabase(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
+            Throw New NotSupportedException("Access databases (.mdb) cannot be read by this stand-in; save the sections as text.")
+        End Function
+    End Class
+
+End Namespace
