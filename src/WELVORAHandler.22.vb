@@ -20,28 +20,28 @@ Partial Public Class WELVORAHandler
         ' the key's case, so every Case label must stay lowercase.
         Select Case e.Cell.Column.Key.ToLower
             Case "longitude", "latitude", "alt_coord_type_code"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("x_coord"))
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("y_coord"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("easting"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("northing"))
             Case "coord_sys_desc"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("y_coord"))
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("x_coord"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("northing"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("easting"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("longitude"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("latitude"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("alt_coord_type_code"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("alt_identifier"))
             Case "depth_to_bottom_of_screen"
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("depth_to_top_of_screen"))
-            ' An easting edit refreshes y_coord, and a northing edit refreshes x_coord. Both also
+            ' An easting edit refreshes northing, and a northing edit refreshes easting. Both also
             ' refresh the remark, latitude/longitude and alternate identifier fields.
             Case "easting"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("y_coord"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("northing"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("remark_1"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("longitude"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("latitude"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("alt_coord_type_code"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("alt_identifier"))
             Case "northing"
-                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("x_coord"))
+                edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("easting"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("remark_1"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("longitude"))
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("latitude"))

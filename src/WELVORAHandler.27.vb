@@ -551,7 +551,7 @@ Partial Public Class WELVORAHandler
     Public Function GetSurfElev(eddRow As DataRow)
         ' A surf_elev of 9999 is treated as no elevation, and the unit is dropped with it so no
         ' unit is stored without an elevation.
-        If eddRow("surf_elev") = "9999" Then
+        If eddRow("surf_elev").ToString = "9999" Then
             Return DBNull.Value
         Else
             Return eddRow("surf_elev")
@@ -559,7 +559,7 @@ Partial Public Class WELVORAHandler
 
     End Function
     Public Function GetSurfElevUnit(eddRow As DataRow)
-        If eddRow("surf_elev") = "9999" Then
+        If eddRow("surf_elev").ToString = "9999" Then
             Return DBNull.Value
         Else
             Return eddRow("elev_unit")

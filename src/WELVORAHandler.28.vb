@@ -174,7 +174,7 @@ Public Partial Class WELVORAHandler
         Dim key As TestAlternateKey
         ' Field results have no method, test type or analysis date columns, so they are keyed as
         ' an INITIAL "FIELD MEASURE" test on the minute-rounded result_date.
-        If eddRow.Table.TableName = "FieldResults_v2" Then
+        If eddRow.Table.TableName = FieldResults.TableName Then
             key.sample_id = GetSampleId(eddRow, targetRow)
             key.analytic_method = "FIELD MEASURE"
             key.analysis_date = GetSmallResultDate(eddRow)
@@ -637,7 +637,7 @@ Public Partial Class WELVORAHandler
                 End If
                 COCId = COCId.ToUpper.Replace("{DATETIME}", "")
             Case "SAMPLER"
-                ' Only the General_Info and FieldSample_v1 sources fill the token. If no sampler
+                ' Only the General_Info and FieldSample sources fill the token. If no sampler
                 ' is found, "{SAMPLER}" stays in the id.
                 If samplerResource.Equals("General_Info") Then
                     If _formatDefinition.Tables.Contains("General_Info") Then
@@ -653,8 +653,8 @@ Public Partial Class WELVORAHandler
                         Next
                     End If
                 End If
-                If samplerResource.Equals("FieldSample_v1") Then
-                    If _formatDefinition.Tables.Contains("FieldSample_v1") Then
+                If samplerResource.Equals(FieldSample.TableName) Then
+                    If _formatDefinition.Tables.Contains(FieldSample.TableName) Then
                         ' The loop only runs if FieldSample has at least one row, and it always
                         ' inserts the sampler argument, never a value taken from the rows.
                         For Each f As DataRow In FieldSample.Rows

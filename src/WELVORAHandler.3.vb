@@ -304,7 +304,7 @@ Partial Public Class WELVORAHandler
                 ERR55(e)
                 ERR57(e)
                 ERR75(e)
-                ERR49(e, Sample)
+                ERR49(e, Location)
 
             Case "sample_date"
                 ERR37(e)

@@ -594,7 +594,7 @@ Partial Public Class WELVORAHandler
                     RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.MissingParentSample)
                 End If
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.ParentSampleRequired)
+                RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.MissingParentSample)
             End If
 
         End With

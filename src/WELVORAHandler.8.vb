@@ -365,7 +365,6 @@ Partial Public Class WELVORAHandler
                             ' In dt_location table
                             RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err59)
                         End If
-                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err59)
                     End If
                 Else
                     RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err59)
@@ -381,9 +380,9 @@ Partial Public Class WELVORAHandler
             ' A TIC retention time is allowed only on TIC results. An empty result_type_code is
             ' not flagged.
             If Not .IsNull("tic_retention_time") AndAlso Not .IsNull("result_type_code") AndAlso .Item("result_type_code").ToString.ToUpperInvariant <> "TIC" Then
-                AddError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err101)
+                AddError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err45)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err101)
+                RemoveError(e.Row, e.Row.Table.Columns("result_type_code"), EddErrors.Err45)
             End If
         End With
     End Sub

@@ -269,16 +269,16 @@ Partial Public Class WELVORAHandler
 
     Friend Sub ERR97(ByVal e As DataColumnChangeEventArgs)
         ' While isLoading is set, task references are not checked at all and any existing error
-        ' 128 on task_code is left in place.
+        ' 126 on task_code is left in place.
         If isLoading Then Return
         With e.Row
             ' The task_code must exist in the submission's Task table. Matching follows that
             ' DataTable's CaseSensitive setting.
             If Not .IsNull("task_code") AndAlso _
                 Task.Select(String.Format("task_code='{0}'", .Item("task_code").ToString.Replace("'", "''"))).Length = 0 Then
-                AddError(e.Row, e.Row.Table.Columns("task_code"), CType(128, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("task_code"), CType(126, EddErrors))
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("task_code"), CType(128, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("task_code"), CType(126, EddErrors))
             End If
         End With
     End Sub

@@ -2,7 +2,7 @@
 ' tab-delimited (or comma-delimited and quoted) with a header row of column names; a zip or .edd
 ' holds one such text entry a section, named by the section; XML is a DataSet's XML. Workbooks
 ' (.xls, .xlsx) and Access databases (.mdb) cannot be read here: their loaders say so.
-' Each loader adds the rows with their values and raises BeforeDataLoad and AfterDataLoad around
+' Each loader adds the rows whole (no cell events) and raises BeforeDataLoad and AfterDataLoad around
 ' the load; the checks run in the processor's check pass (EddFormatDefinition.Check).
 Imports System.IO
 Imports System.IO.Compression
@@ -32,11 +32,11 @@ Namespace EarthSoft.EDP.IO
                 While line IsNot Nothing
                     If line.Trim.Length > 0 Then
                         Dim values() As String = Split(line, delimiter, quote)
-                        Dim row As DataRow = table.NewRow
+                        Dim items(table.Columns.Count - 1) As Object
                         For i As Integer = 0 To Math.Min(header.Length, values.Length) - 1
-                            If values(i).Length > 0 Then row(header(i).Trim) = values(i)
+                            If values(i).Length > 0 Then items(table.Columns(header(i).Trim).Ordinal) = values(i)
                         Next
-                        table.Rows.Add(row)
+                        table.Rows.Add(items)
                     End If
                     line = reader.ReadLine
                 End While
@@ -114,11 +114,11 @@ Namespace EarthSoft.EDP.IO
                 edd.RaiseBeforeDataLoad()
                 Try
                     For Each source As DataRow In data.Tables(table.TableName).Rows
-                        Dim row As DataRow = table.NewRow
+                        Dim items(table.Columns.Count - 1) As Object
                         For Each column As DataColumn In source.Table.Columns
-                            If table.Columns.Contains(column.ColumnName) AndAlso Not source.IsNull(column) Then row(column.ColumnName) = source(column)
+                            If table.Columns.Contains(column.ColumnName) AndAlso Not source.IsNull(column) Then items(table.Columns(column.ColumnName).Ordinal) = source(column)
                         Next
-                        table.Rows.Add(row)
+                        table.Rows.Add(items)
                     Next
                 Finally
                     edd.RaiseAfterDataLoad()

@@ -1,0 +1,153 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports EarthSoft.EDP
+Imports Xunit
+
+Public Class CheckTests
+
+    ' Job 1: the format loads, the handler binds every section and its checks are hooked.
+    <Fact>
+    Public Sub LoadFormat()
+        Dim efd As EddFormatDefinition = Program.Load()
+        Assert.Equal(35, efd.Tables.Count)
+        Assert.IsType(Of EddRelation)(efd.Tables("Well_v5").ParentRelations("FK_Location_Well"))
+        Dim row As DataRow = efd.Tables("Location_v5").Rows.Add("L-1")
+        row("data_provider") = "UNKNOWN"
+        Assert.Contains(EddErrors.Err54, Codes(row, "data_provider"))
+    End Sub
+
+    ' Job 2: text, csv, zip and xml files open through the handler; workbooks and Access
+    ' databases cannot be read here.
+    <Fact>
+    Public Sub OpenFiles()
+        Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName
+        File.WriteAllText(Path.Combine(folder, "Task_v5.csv"), "task_code,task_desc" & vbLf & "T-2,""Annual, full""" & vbLf)
+        Using zip As ZipArchive = ZipFile.Open(Path.Combine(folder, "edd.zip"), ZipArchiveMode.Create)
+            zip.CreateEntryFromFile(Data("WaterLevel_v5.txt"), "WaterLevel_v5.txt")
+        End Using
+        Dim xml As New DataSet("edd")
+        xml.Tables.Add("DataProvider_v5").Columns.Add("data_provider")
+        xml.Tables(0).Rows.Add("ACME")
+        xml.WriteXml(Path.Combine(folder, "edd.xml"))
+
+        Dim efd As EddFormatDefinition = Program.Load(Data("Location_v5.txt"), Path.Combine(folder, "Task_v5.csv"), Path.Combine(folder, "edd.zip"), Path.Combine(folder, "edd.xml"))
+        Assert.Equal(3, efd.Tables("Location_v5").Rows.Count)
+        Assert.Equal("Annual, full", efd.Tables("Task_v5").Rows(0)("task_desc"))
+        Assert.Equal("NM", efd.Tables("WaterLevel_v5").Rows(0)("measurement_method"))
+        Assert.Equal("ACME", efd.Tables("DataProvider_v5").Rows(0)("data_provider"))
+        Assert.Throws(Of NotSupportedException)(Function() efd.CustomHandler.Open("edd.xlsx", efd))
+        Assert.Throws(Of NotSupportedException)(Function() efd.CustomHandler.Open("edd.mdb", efd))
+    End Sub
+
+    ' Job 3: a refused data provider is flagged and cleared when mended; the county fills the
+    ' state; comment rows are not checked.
+    <Fact>
+    Public Sub SiteAndLocationChecks()
+        Dim efd As EddFormatDefinition = LoadData("Location_v5.txt")
+        Dim rows As DataRowCollection = efd.Tables("Location_v5").Rows
+        Assert.Empty(Codes(rows(0), "sys_loc_code"))
+        Assert.Empty(Codes(rows(1), "data_provider"))
+        Assert.Equal(New EddErrors() {EddErrors.Err54, EddErrors.Err62}, Codes(rows(2), "data_provider"))
+        Assert.Equal("DE", rows(1)("loc_state_code"))
+        rows(2)("data_provider") = "ACME"
+        Assert.Empty(Codes(rows(2), "data_provider"))
+    End Sub
+
+    ' Job 4: easting/northing in SP NAD 83 DE 0700 give latitude/longitude and back (checked
+    ' against a transverse Mercator computed apart); an unknown system converts nothing.
+    <Fact>
+    Public Sub ConvertCoordinates()
+        Dim efd As EddFormatDefinition = LoadData("Location_v5.txt")
+        Dim location As DataTable = efd.Tables("Location_v5")
+        Assert.Equal(38.9008646, CDbl(location.Rows(1)("latitude")), 6)
+        Assert.Equal(-75.4166667, CDbl(location.Rows(1)("longitude")), 6)
+
+        Dim row As DataRow = location.Rows.Add("L-2")
+        row("coord_sys_desc") = "SP NAD 83 DE 0700"
+        row("alt_coord_type_code") = "GPS"
+        row("longitude") = "-75.5"
+        row("latitude") = "39.0"
+        Assert.Equal(192781.17, CDbl(row("easting")), 1)
+        Assert.Equal(111008.71, CDbl(row("northing")), 1)
+
+        row = location.Rows.Add("L-3")
+        row("coord_sys_desc") = "UTM 18N"
+        row("easting") = "190000"
+        row("northing") = "90000"
+        Assert.True(row.IsNull("latitude"))
+    End Sub
+
+    ' Job 5: a PZMTR location needs a well row; adding the well clears the error. A diameter
+    ' without its unit is flagged.
+    <Fact>
+    Public Sub WellAndGeologyChecks()
+        Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Well_v5.txt")
+        Dim location As DataRow = efd.Tables("Location_v5").Rows(1)
+        location("loc_type") = "PZMTR"
+        Assert.Contains(CType(187, EddErrors), Codes(location, "loc_type"))
+        efd.Tables("Well_v5").Rows.Add("MW-1")
+        Assert.DoesNotContain(CType(187, EddErrors), Codes(location, "loc_type"))
+
+        Dim segment As DataRow = efd.Tables("WellConstruction_v5").Rows.Add("MW-1")
+        segment("inner_diameter") = "2"
+        Assert.NotEmpty(Codes(segment, "diameter_unit"))
+    End Sub
+
+    ' Job 6: a sample with no result, a sample whose location is nowhere, a result value
+    ' without its unit, and a parent sample a field duplicate needs.
+    <Fact>
+    Public Sub SampleAndResultChecks()
+        Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt")
+        Dim samples As DataRowCollection = efd.Tables("Sample_v5").Rows
+        Assert.Empty(Codes(samples(0)))
+        Assert.Equal(New EddErrors() {EddErrors.MissingChildRecords}, Codes(samples(2)))
+        Assert.Contains(EddErrors.Err105, Codes(samples(1), "sys_loc_code"))
+        Assert.DoesNotContain(EddErrors.Err105, Codes(samples(0), "sys_loc_code"))
+        Assert.Contains(EddErrors.MissingParentSample, Codes(samples(2), "parent_sample_code"))
+        Dim results As DataRowCollection = efd.Tables("TestResultQC_v5").Rows
+        Assert.Contains(EddErrors.Err101, Codes(results(1), "result_unit"))
+        Assert.Empty(Codes(results(0), "result_unit"))
+    End Sub
+
+    ' Job 7: a water level that was not measured must have no depth and a remark.
+    <Fact>
+    Public Sub WaterLevelChecks()
+        Dim row As DataRow = LoadData("WaterLevel_v5.txt").Tables("WaterLevel_v5").Rows(0)
+        Assert.Contains(EddErrors.Err124, Codes(row, "water_level_depth"))
+        Assert.Contains(EddErrors.Err125, Codes(row, "remark"))
+        row("remark") = "Well was dry"
+        Assert.Empty(Codes(row, "remark"))
+    End Sub
+
+    ' Job 8: a vapour intrusion sample with a tracer test needs the seal, an air sample its
+    ' duration.
+    <Fact>
+    Public Sub VaporIntrusionChecks()
+        Dim row As DataRow = LoadData("VI_Samples_v5.txt").Tables("VI_Samples_v5").Rows(0)
+        Assert.Contains(EddErrors.Err112, Codes(row, "seal_adequate_yn"))
+        Assert.Contains(EddErrors.Err110, Codes(row, "sample_duration"))
+        row("tracer_test_conducted_yn") = "N"
+        Assert.Empty(Codes(row, "seal_adequate_yn"))
+    End Sub
+
+    ' The slips mended in the rules: each gives the result its text describes.
+    <Fact>
+    Public Sub MendedRules()
+        Dim efd As EddFormatDefinition = LoadData("Task_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt")
+        Dim chemistry As DataRow = efd.Tables("BasicChemistry_v5").Rows.Add("C-1")
+        chemistry("task_code") = "T-9"
+        Assert.Equal(New EddErrors() {EddErrors.Err126}, Codes(chemistry, "task_code"))
+        chemistry("task_code") = "T-1"
+        Assert.Empty(Codes(chemistry, "task_code"))
+
+        Dim result As DataRow = efd.Tables("TestResultQC_v5").Rows(1)
+        Assert.Contains(EddErrors.Err45, Codes(result, "result_type_code"))
+        result("result_type_code") = "TIC"
+        Assert.DoesNotContain(EddErrors.Err45, Codes(result, "result_type_code"))
+
+        Dim sample As DataRow = efd.Tables("Sample_v5").Rows(2)
+        sample("sample_type_code") = DBNull.Value
+        Assert.DoesNotContain(EddErrors.MissingParentSample, Codes(sample, "parent_sample_code"))
+    End Sub
+
+End Class

@@ -1,0 +1,19 @@
+Imports System.IO
+Imports EarthSoft.EDP
+
+''' <summary>
+''' Loads files of tests/data through the example's host part and reads the codes on a cell.
+''' </summary>
+Public Module Host
+    Public Function Data(ByVal name As String) As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)
+    End Function
+
+    Public Function LoadData(ByVal ParamArray names() As String) As EddFormatDefinition
+        Return Program.Load(Array.ConvertAll(names, AddressOf Data))
+    End Function
+
+    Public Function Codes(ByVal row As DataRow, Optional ByVal column As String = Nothing) As EddErrors()
+        Return New EddError(If(column Is Nothing, row.RowError, row.GetColumnError(column)), Nothing).Codes.ToArray
+    End Function
+End Module
