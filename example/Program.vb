@@ -2,6 +2,7 @@
 ' the handler, calls AddDataHandlers, opens EDD files through the handler and prints the errors.
 Imports System.IO
 Imports EarthSoft.EDP
+Imports Infragistics.Win.UltraWinGrid
 
 Public Module Program
 
@@ -25,9 +26,26 @@ Public Module Program
         Return efd
     End Function
 
+    ''' <summary>
+    ''' The grid event of a cell of a section's row (row counted from 1).
+    ''' </summary>
+    Public Function CellEvent(ByVal efd As EddFormatDefinition, ByVal section As String, ByVal row As Integer, ByVal column As String) As CellEventArgs
+        Return New CellEventArgs(New UltraGridCell(New UltraGridRow(efd.Tables(section).Rows(row - 1)), column))
+    End Function
+
+    ''' <summary>
+    ''' A cell edit as the grid makes it: the value is set, then the handler hears of it.
+    ''' </summary>
+    Public Sub Edit(ByVal efd As EddFormatDefinition, ByVal section As String, ByVal row As Integer, ByVal column As String, ByVal value As String)
+        Dim e As CellEventArgs = CellEvent(efd, section, row, column)
+        e.Cell.Value = If(value.Length = 0, DBNull.Value, CObj(value))
+        efd.CustomHandler.Grid_AfterCellUpdate(Nothing, e, New EddGrids(efd))
+    End Sub
+
+    <STAThread>
     Public Function Main(ByVal args() As String) As Integer
         If args.Length < 2 Then
-            Console.Error.WriteLine("usage: example check FILE...")
+            Console.Error.WriteLine("usage: example check FILE... | edit FILE... SECTION ROW COLUMN VALUE | attach FILE... ROW")
             Return 2
         End If
         Dim files() As String = args.Skip(1).ToArray
@@ -37,6 +55,20 @@ Public Module Program
                 Dim errors As List(Of String) = efd.ErrorList
                 errors.ForEach(AddressOf Console.WriteLine)
                 Console.WriteLine("{0} error(s)", errors.Count)
+            Case "edit"
+                Dim efd As EddFormatDefinition = Load(files.Take(files.Length - 4).ToArray)
+                Dim section As String = files(files.Length - 4)
+                Dim row As Integer = CInt(files(files.Length - 3))
+                Edit(efd, section, row, files(files.Length - 2), files(files.Length - 1))
+                For Each line As String In efd.ErrorList
+                    If line.StartsWith(section & vbTab & row & vbTab) Then Console.WriteLine(line)
+                Next
+            Case "attach"
+                Dim efd As EddFormatDefinition = Load(files.Take(files.Length - 1).ToArray)
+                Dim row As Integer = CInt(files.Last)
+                efd.CustomHandler.Grid_ClickCellButton(Nothing, CellEvent(efd, "Files_v5", row, "file_name"), New EddGrids(efd))
+                Dim data As DataRow = efd.Tables("Files_v5").Rows(row - 1)
+                Console.WriteLine("file_name={0}{4}file_type={1}{4}file_date={2}{4}content={3}", data("file_name"), data("file_type"), data("file_date"), data("content"), vbLf)
             Case Else
                 Console.Error.WriteLine("unknown command: " & args(0))
                 Return 2
