@@ -46,7 +46,7 @@ Namespace EarthSoft.Common.Data
             If String.IsNullOrEmpty(connectionString) Then Return Nothing
             Dim facility As String = Environment.GetEnvironmentVariable("WELVORA_FACILITY_ID")
             Dim mode As String = Environment.GetEnvironmentVariable("WELVORA_SECURITY_MODE")
-            Return New SqlConnection(connectionString, If(String.IsNullOrEmpty(facility), 1, CInt(facility)),
+            Return New Connection(connectionString, If(String.IsNullOrEmpty(facility), 1, CInt(facility)),
                 If(String.IsNullOrEmpty(mode), SecurityModes.Unrestricted, CType([Enum].Parse(GetType(SecurityModes), mode, True), SecurityModes)))
         End Function
 
