@@ -20,6 +20,7 @@ Public Module Program
         handler.AddDataHandlers(efd)
         For Each file As String In files
             Dim name As String = Path.GetFileNameWithoutExtension(file)
+            efd.EddFilename = file
             handler.Open(file, efd, name.Substring(name.LastIndexOf("."c) + 1))
         Next
         efd.Check()
@@ -45,7 +46,7 @@ Public Module Program
     <STAThread>
     Public Function Main(ByVal args() As String) As Integer
         If args.Length < 2 Then
-            Console.Error.WriteLine("usage: example check FILE... | edit FILE... SECTION ROW COLUMN VALUE | attach FILE... ROW")
+            Console.Error.WriteLine("usage: example check FILE... | edit FILE... SECTION ROW COLUMN VALUE | attach FILE... ROW | create FILE...")
             Return 2
         End If
         Dim files() As String = args.Skip(1).ToArray
@@ -69,6 +70,19 @@ Public Module Program
                 efd.CustomHandler.Grid_ClickCellButton(Nothing, CellEvent(efd, "Files_v5", row, "file_name"), New EddGrids(efd))
                 Dim data As DataRow = efd.Tables("Files_v5").Rows(row - 1)
                 Console.WriteLine("file_name={0}{4}file_type={1}{4}file_date={2}{4}content={3}", data("file_name"), data("file_type"), data("file_date"), data("content"), vbLf)
+            Case "create"
+                Dim efd As EddFormatDefinition = Load(files)
+                If efd.package.Connection Is Nothing Then
+                    Console.Error.WriteLine("create writes to the database: set WELVORA_DB")
+                    Return 1
+                End If
+                For Each table As DataTable In efd.Create(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WELVORA.create.txt"), 1).Tables
+                    If table.Rows.Count = 0 Then Continue For
+                    Console.WriteLine("{0}{1}{2}", table.TableName, vbLf, String.Join(vbTab, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)))
+                    For Each row As DataRow In table.Rows
+                        Console.WriteLine(String.Join(vbTab, row.ItemArray))
+                    Next
+                Next
             Case Else
                 Console.Error.WriteLine("unknown command: " & args(0))
                 Return 2

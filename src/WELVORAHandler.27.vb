@@ -438,7 +438,7 @@ Partial Public Class WELVORAHandler
             End If
 
         End If
-        Return targetRow1.Item("sys_loc_code")
+        Return targetRow1.Item("sys_loc_code").ToString
 
     End Function
 

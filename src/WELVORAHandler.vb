@@ -275,6 +275,15 @@ Partial Public Class WELVORAHandler
         err80MatrixCodes.Add("AI")
         err80MatrixCodes.Add("AT")
 
+        ' The create settings and the submission address come from the project's settings.
+        generateEquipment = My.Settings.generateEquipment
+        qcUpdateSysLocCode = My.Settings.qcUpdateSysLocCode
+        cocCreateEnum = My.Settings.cocCreateEnum
+        schemaCOCId = My.Settings.schemaCOCId
+        cocDate = My.Settings.cocDate
+        samplerResource = My.Settings.samplerResource
+        m_Url = My.Settings.edpSubmit_Url
+
     End Sub
 
 

@@ -12,7 +12,7 @@ Imports System.Collections.Generic
 
 Namespace EarthSoft.EDP
 
-    Public Class EddFormatDefinition
+    Partial Public Class EddFormatDefinition
         Inherits DataSet
 
         Public Property package As New EddPackage

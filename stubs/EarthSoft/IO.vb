@@ -99,7 +99,6 @@ Namespace EarthSoft.EDP.IO
                     Next
                 Next
             End Using
-            efd.EddFilename = filename
             Return True
         End Function
     End Class
@@ -124,7 +123,6 @@ Namespace EarthSoft.EDP.IO
                     edd.RaiseAfterDataLoad()
                 End Try
             Next
-            efd.EddFilename = filename
             Return True
         End Function
     End Class

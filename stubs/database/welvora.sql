@@ -7,3 +7,5 @@ create table dt_sample (sample_id integer, facility_id integer, sys_sample_code 
 create table rt_company (company_code text, company_type text);
 create table st_group_type (group_type text);
 create sequence sample_id_seq start 1000;
+create table all_constraints (owner text, constraint_name text, search_condition text);
+create table all_cons_columns (owner text, constraint_name text, table_name text, column_name text);
