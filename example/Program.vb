@@ -46,7 +46,7 @@ Public Module Program
     <STAThread>
     Public Function Main(ByVal args() As String) As Integer
         If args.Length < 2 Then
-            Console.Error.WriteLine("usage: example check FILE... | edit FILE... SECTION ROW COLUMN VALUE | attach FILE... ROW | create FILE...")
+            Console.Error.WriteLine("usage: example check FILE... | edit FILE... SECTION ROW COLUMN VALUE | attach FILE... ROW | create FILE... | sign FILE...")
             Return 2
         End If
         Dim files() As String = args.Skip(1).ToArray
@@ -83,6 +83,9 @@ Public Module Program
                         Console.WriteLine(String.Join(vbTab, row.ItemArray))
                     Next
                 Next
+            Case "sign"
+                Dim efd As EddFormatDefinition = Load(files)
+                System.Windows.Forms.Application.Run(New SignSubmit(efd))
             Case Else
                 Console.Error.WriteLine("unknown command: " & args(0))
                 Return 2

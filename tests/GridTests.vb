@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Threading
 Imports EarthSoft.EDP
 Imports Xunit
 
@@ -35,15 +34,6 @@ Public Class GridTests
         Assert.Equal({"northing", "remark_1", "longitude", "latitude", "alt_coord_type_code", "alt_identifier"}, grids.Updated)
     End Sub
 
-    Private Shared Sub Answer(ByVal ParamArray keys() As String)
-        Dim answer As New Thread(Sub()
-                                     Thread.Sleep(2500)
-                                     Process.Start("xdotool", String.Join(" ", keys)).WaitForExit()
-                                     Process.Start("xdotool", "key Return").WaitForExit()
-                                 End Sub)
-        answer.Start()
-    End Sub
-
     ' Job 11: a file picked in the dialog fills file_type (from the lookup, or the extension
     ' without a match), file_date and the content marker; a cancelled dialog changes nothing.
     <Fact>
@@ -54,7 +44,7 @@ Public Class GridTests
         Dim efd As EddFormatDefinition = LoadData("Files_v5.txt")
         Dim row As DataRow = efd.Tables("Files_v5").Rows(0)
 
-        Answer("type --delay 20 " & pdf)
+        Answer("type --delay 20 " & pdf, "key Return")
         efd.CustomHandler.Grid_ClickCellButton(Nothing, Program.CellEvent(efd, "Files_v5", 1, "file_name"), New EddGrids(efd))
         Assert.Equal("plan.pdf", row("file_name"))
         Assert.Equal("PDF", row("file_type"))
@@ -64,7 +54,7 @@ Public Class GridTests
         Dim log As String = Path.Combine(folder, "notes.log")
         File.WriteAllText(log, "")
         CType(efd.Tables("Files_v5").Columns("file_type"), EddColumn).Lookup = Nothing
-        Answer("type --delay 20 " & log)
+        Answer("type --delay 20 " & log, "key Return")
         efd.CustomHandler.Grid_ClickCellButton(Nothing, Program.CellEvent(efd, "Files_v5", 1, "file_name"), New EddGrids(efd))
         Assert.Equal(".log", row("file_type"))
 

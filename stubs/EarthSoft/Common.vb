@@ -15,11 +15,11 @@ Namespace EarthSoft.Common
         End Enum
 
         ''' <summary>
-        ''' Shows a message box; where no one can answer one (no desktop, or input redirected, as
-        ''' in a console run), writes the text to standard error instead.
+        ''' Shows a message box over the program's open windows; from a console run with no window
+        ''' open, or with no display, the text goes to standard error instead, so nothing blocks.
         ''' </summary>
         Public Shared Function Show(ByVal text As String, ByVal type As Type, ByVal caption As String, ByVal buttons As MessageBoxButtons, ByVal defaultButton As MessageBoxDefaultButton) As DialogResult
-            If Not Environment.UserInteractive OrElse Console.IsInputRedirected OrElse String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
+            If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) OrElse Application.OpenForms.Count = 0 Then
                 Console.Error.WriteLine(text)
                 Return DialogResult.OK
             End If
