@@ -16,8 +16,8 @@ Public Class CheckTests
         Assert.Contains(EddErrors.Err54, Codes(row, "data_provider"))
     End Sub
 
-    ' Job 2: text, csv, zip and xml files open through the handler; workbooks and Access
-    ' databases cannot be read here.
+    ' Job 2: text, csv, zip, xml and workbook files open through the handler; Access databases
+    ' cannot be read here.
     <Fact>
     Public Sub OpenFiles()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName
@@ -30,17 +30,18 @@ Public Class CheckTests
         xml.Tables(0).Rows.Add("ACME")
         xml.WriteXml(Path.Combine(folder, "edd.xml"))
 
-        Dim efd As EddFormatDefinition = Program.Load(Data("Location_v5.txt"), Path.Combine(folder, "Task_v5.csv"), Path.Combine(folder, "edd.zip"), Path.Combine(folder, "edd.xml"))
+        Dim efd As EddFormatDefinition = Program.Load(Data("Location_v5.txt"), Path.Combine(folder, "Task_v5.csv"), Path.Combine(folder, "edd.zip"), Path.Combine(folder, "edd.xml"), Data("edd.xlsx"))
         Assert.Equal(3, efd.Tables("Location_v5").Rows.Count)
         Assert.Equal("Annual, full", efd.Tables("Task_v5").Rows(0)("task_desc"))
         Assert.Equal("NM", efd.Tables("WaterLevel_v5").Rows(0)("measurement_method"))
         Assert.Equal("ACME", efd.Tables("DataProvider_v5").Rows(0)("data_provider"))
-        Assert.Throws(Of NotSupportedException)(Function() efd.CustomHandler.Open("edd.xlsx", efd))
+        Assert.Equal("North yard", efd.Tables("Subfacility_v5").Rows(0)("subfacility_name"))
         Assert.Throws(Of NotSupportedException)(Function() efd.CustomHandler.Open("edd.mdb", efd))
     End Sub
 
     ' Job 3: a refused data provider is flagged and cleared when mended; the county fills the
-    ' state; comment rows are not checked.
+    ' state; comment rows are not checked; data provider and task rows tie the sections' codes to
+    ' them, and deleting the last one unties them.
     <Fact>
     Public Sub SiteAndLocationChecks()
         Dim efd As EddFormatDefinition = LoadData("Location_v5.txt")
@@ -51,6 +52,12 @@ Public Class CheckTests
         Assert.Equal("DE", rows(1)("loc_state_code"))
         rows(2)("data_provider") = "ACME"
         Assert.Empty(Codes(rows(2), "data_provider"))
+
+        efd = LoadData("Location_v5.txt", "DataProvider_v5.txt", "Task_v5.txt")
+        Assert.True(efd.Relations.Contains("FK_data_provider_Location_v5_data_provider"))
+        Assert.True(efd.Relations.Contains("FK_task_code_Location_v5_task_code"))
+        efd.Tables("Task_v5").Rows(0).Delete()
+        Assert.False(efd.Relations.Contains("FK_task_code_Location_v5_task_code"))
     End Sub
 
     ' Job 4: easting/northing in SP NAD 83 DE 0700 give latitude/longitude and back (checked

@@ -39,8 +39,9 @@ Public Class DatabaseTests
         Assert.NotNull(efd.package.Tables("rt_sample_type").Rows.Find("N"))
     End Sub
 
-    ' Job 6 with a database: a sample and date already stored is a warning (Err26); a location
-    ' known only to the database is accepted, an unknown one is not.
+    ' With a database: a sample and date already stored is a warning (Err26); a location known only
+    ' to the database is accepted for a sample, a water level and a VI outdoor location, an unknown
+    ' one is not.
     <Fact>
     Public Sub SampleAndLocationInDatabase()
         Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt")
@@ -50,6 +51,15 @@ Public Class DatabaseTests
         Assert.DoesNotContain(EddErrors.Err105, Codes(samples(1), "sys_loc_code"))
         samples(1)("sys_loc_code") = "ZZ-1"
         Assert.Contains(EddErrors.Err105, Codes(samples(1), "sys_loc_code"))
+
+        For Each section As String In {"WaterLevel_v5", "VI_Outdoor_Locations_v5"}
+            Dim known As DataRow = efd.Tables(section).Rows.Add("XX-9")
+            Dim unknown As DataRow = efd.Tables(section).Rows.Add("ZZ-1")
+            known("sys_loc_code") = "XX-9"
+            unknown("sys_loc_code") = "ZZ-1"
+            Assert.Empty(Codes(known, "sys_loc_code"))
+            Assert.Equal(New EddErrors() {If(section = "WaterLevel_v5", CType(191, EddErrors), EddErrors.Err59)}, Codes(unknown, "sys_loc_code"))
+        Next
     End Sub
 
     ' Job 12 with a database: a stored task is not new, another is; the company type comes from

@@ -315,9 +315,13 @@ Namespace EarthSoft.EDP
         Public Event AfterDataLoad(ByVal table As EddTable)
 
         Friend Format As EddFormatDefinition
+        Public Shadows ReadOnly Property ParentRelations As EddRelationCollection
+        Public Shadows ReadOnly Property ChildRelations As EddRelationCollection
 
         Public Sub New(ByVal name As String)
             MyBase.New(name)
+            ParentRelations = New EddRelationCollection(Me, MyBase.ParentRelations)
+            ChildRelations = New EddRelationCollection(Me, MyBase.ChildRelations)
         End Sub
 
         Public Function IsCommentRow(ByVal row As DataRow) As Boolean
@@ -330,6 +334,34 @@ Namespace EarthSoft.EDP
 
         Friend Sub RaiseAfterDataLoad()
             RaiseEvent AfterDataLoad(Me)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A section's parent or child relations. A relation belongs to the format once, so adding it
+    ''' on both its tables, or removing it from both, is done once.
+    ''' </summary>
+    Public Class EddRelationCollection
+        Private ReadOnly _table As DataTable
+        Private ReadOnly _relations As DataRelationCollection
+
+        Friend Sub New(ByVal table As DataTable, ByVal relations As DataRelationCollection)
+            _table = table
+            _relations = relations
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal name As String) As DataRelation
+            Get
+                Return _relations(name)
+            End Get
+        End Property
+
+        Public Sub Add(ByVal relation As DataRelation)
+            If Not _table.DataSet.Relations.Contains(relation.RelationName) Then _table.DataSet.Relations.Add(relation)
+        End Sub
+
+        Public Sub Remove(ByVal name As String)
+            If _table.DataSet.Relations.Contains(name) Then _table.DataSet.Relations.Remove(name)
         End Sub
     End Class
 

@@ -1,7 +1,7 @@
 ' Stand-in for the EDD processor's file loaders (EarthSoft.EDP.IO). Text files are
 ' tab-delimited (or comma-delimited and quoted) with a header row of column names; a zip or .edd
-' holds one such text entry a section, named by the section; XML is a DataSet's XML. Workbooks
-' (.xls, .xlsx) and Access databases (.mdb) cannot be read here: their loaders say so.
+' holds one such text entry a section, named by the section; XML is a DataSet's XML; a workbook
+' holds a sheet per section. Access databases (.mdb) cannot be read here: their loader says so.
 ' Each loader adds the rows whole (no cell events) and raises BeforeDataLoad and AfterDataLoad around
 ' the load; the checks run in the processor's check pass (EddFormatDefinition.Check).
 Imports System.IO
@@ -128,11 +128,34 @@ Namespace EarthSoft.EDP.IO
     End Class
 
     ''' <summary>
-    ''' Workbooks cannot be read here.
+    ''' A workbook holds a sheet per section, named by the section, with a header row. The served
+    ''' package ExcelDataReader reads .xlsx (and .xls).
     ''' </summary>
     Public Class ExcelFile
         Public Shared Function LoadWorkbook(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
-            Throw New NotSupportedException("Workbooks (.xls, .xlsx) cannot be read by this stand-in; save the sections as text.")
+            Using stream As FileStream = File.OpenRead(filename), reader As ExcelDataReader.IExcelDataReader = ExcelDataReader.ExcelReaderFactory.CreateReader(stream)
+                Do
+                    If Not efd.Tables.Contains(reader.Name) OrElse Not reader.Read Then Continue Do
+                    Dim table As EddTable = efd.GetTable(reader.Name)
+                    Dim header As New List(Of String)
+                    For i As Integer = 0 To reader.FieldCount - 1
+                        header.Add(Convert.ToString(reader.GetValue(i)))
+                    Next
+                    table.RaiseBeforeDataLoad()
+                    Try
+                        While reader.Read
+                            Dim items(table.Columns.Count - 1) As Object
+                            For i As Integer = 0 To header.Count - 1
+                                If table.Columns.Contains(header(i)) AndAlso reader.GetValue(i) IsNot Nothing Then items(table.Columns(header(i)).Ordinal) = Convert.ToString(reader.GetValue(i), Globalization.CultureInfo.InvariantCulture)
+                            Next
+                            table.Rows.Add(items)
+                        End While
+                    Finally
+                        table.RaiseAfterDataLoad()
+                    End Try
+                Loop While reader.NextResult
+            End Using
+            Return True
         End Function
     End Class
 
