@@ -36,7 +36,7 @@ Public Class CheckTests
         Assert.Equal("NM", efd.Tables("WaterLevel_v5").Rows(0)("measurement_method"))
         Assert.Equal("ACME", efd.Tables("DataProvider_v5").Rows(0)("data_provider"))
         Assert.Equal("North yard", efd.Tables("Subfacility_v5").Rows(0)("subfacility_name"))
-        Assert.Throws(Of NotSupportedException)(Function() efd.CustomHandler.Open("edd.mdb", efd))
+        Assert.False(efd.CustomHandler.Open("edd.mdb", efd))
     End Sub
 
     ' Job 3: a refused data provider is flagged and cleared when mended; the county fills the

@@ -98,9 +98,9 @@ Public Class CreateTests
         Assert.Empty(target.Tables("dt_equipment").Rows)
         Assert.True(Rows(target, "dt_sample", "sys_sample_code = 'S-4'").Single().IsNull("sys_loc_code"))
 
-        My.MySettings.Default.cocCreateEnum = "COC_Analysis"
-        My.MySettings.Default.generateEquipment = True
-        My.MySettings.Default.qcUpdateSysLocCode = True
+        My.MySettings.Default("cocCreateEnum") = "COC_Analysis"
+        My.MySettings.Default("generateEquipment") = True
+        My.MySettings.Default("qcUpdateSysLocCode") = True
         target = Create(LoadData(files))
         Assert.Single(target.Tables("dt_coc").Rows)
         Assert.Single(target.Tables("dt_coc_analysis").Rows)

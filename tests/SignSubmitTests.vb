@@ -83,7 +83,7 @@ Public Class SignSubmitTests
         Dim store As String = Path.Combine(_folder, "store")
         Dim server As New SubmitServer(8766, store, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "users.txt"))
         server.Start()
-        My.MySettings.Default.edpSubmit_Url = "http://127.0.0.1:8766/"
+        My.MySettings.Default("edpSubmit_Url") = "http://127.0.0.1:8766/"
         Try
             Dim efd As EddFormatDefinition = LoadData("Location_v5.txt")
             For i As Integer = 1 To 500

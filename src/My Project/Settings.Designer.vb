@@ -23,88 +23,67 @@ Namespace My
             End Get
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
-        Public Property generateEquipment() As Boolean
+        Public ReadOnly Property generateEquipment() As Boolean
             Get
                 Return CType(Me("generateEquipment"),Boolean)
             End Get
-            Set
-                Me("generateEquipment") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
-        Public Property qcUpdateSysLocCode() As Boolean
+        Public ReadOnly Property qcUpdateSysLocCode() As Boolean
             Get
                 Return CType(Me("qcUpdateSysLocCode"),Boolean)
             End Get
-            Set
-                Me("qcUpdateSysLocCode") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property cocCreateEnum() As String
+        Public ReadOnly Property cocCreateEnum() As String
             Get
                 Return CType(Me("cocCreateEnum"),String)
             End Get
-            Set
-                Me("cocCreateEnum") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property schemaCOCId() As String
+        Public ReadOnly Property schemaCOCId() As String
             Get
                 Return CType(Me("schemaCOCId"),String)
             End Get
-            Set
-                Me("schemaCOCId") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property cocDate() As String
+        Public ReadOnly Property cocDate() As String
             Get
                 Return CType(Me("cocDate"),String)
             End Get
-            Set
-                Me("cocDate") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property samplerResource() As String
+        Public ReadOnly Property samplerResource() As String
             Get
                 Return CType(Me("samplerResource"),String)
             End Get
-            Set
-                Me("samplerResource") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8765/")>  _
-        Public Property edpSubmit_Url() As String
+        Public ReadOnly Property edpSubmit_Url() As String
             Get
                 Return CType(Me("edpSubmit_Url"),String)
             End Get
-            Set
-                Me("edpSubmit_Url") = value
-            End Set
         End Property
     End Class
 End Namespace

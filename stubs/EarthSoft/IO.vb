@@ -160,11 +160,12 @@ Namespace EarthSoft.EDP.IO
     End Class
 
     ''' <summary>
-    ''' Access databases cannot be read here.
+    ''' Access databases cannot be read here: the loader says so and loads nothing.
     ''' </summary>
     Public Class MdbFile
         Public Shared Function LoadDatabase(ByVal filename As String, ByVal efd As EddFormatDefinition) As Boolean
-            Throw New NotSupportedException("Access databases (.mdb) cannot be read by this stand-in; save the sections as text.")
+            EarthSoft.Common.Message.Show("Access databases (.mdb) cannot be read by this stand-in; save the sections as text.", EarthSoft.Common.Message.Type.Info, "", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxDefaultButton.Button1)
+            Return False
         End Function
     End Class
 
