@@ -9,4 +9,8 @@ dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
 export WELVORA_TEST_DB=$(stubs/database/start.sh)
 trap stubs/database/stop.sh EXIT
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
-xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" bin/Tests/Tests.dll -parallel none "$@"
+set +e
+xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" bin/Tests/Tests.dll -parallel none "$@" | tee bin/tests.log
+status=${PIPESTATUS[0]}
+sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/echo "$((\1-\2-\3-\4)) passed, $((\2+\3)) failed, \4 skipped"/p' bin/tests.log | bash
+exit $status

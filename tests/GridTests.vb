@@ -35,7 +35,8 @@ Public Class GridTests
     End Sub
 
     ' Job 11: a file picked in the dialog fills file_type (from the lookup, or the extension
-    ' without a match), file_date and the content marker; a cancelled dialog changes nothing.
+    ' without a match), file_date and the content marker; a cancelled dialog changes nothing; a
+    ' file gone before the fields are filled clears them.
     <Fact>
     Public Sub AttachFile()
         Dim folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName
@@ -61,6 +62,11 @@ Public Class GridTests
         Answer("key Escape")
         efd.CustomHandler.Grid_ClickCellButton(Nothing, Program.CellEvent(efd, "Files_v5", 1, "file_name"), New EddGrids(efd))
         Assert.Equal("notes.log", row("file_name"))
+
+        AddHandler efd.Tables("Files_v5").ColumnChanged, Sub(sender, e) File.Delete(log)
+        Answer("type --delay 20 " & log, "key Return")
+        efd.CustomHandler.Grid_ClickCellButton(Nothing, Program.CellEvent(efd, "Files_v5", 1, "file_name"), New EddGrids(efd))
+        Assert.True(row.IsNull("file_type") AndAlso row.IsNull("file_date") AndAlso row.IsNull("content"))
     End Sub
 
 End Class
