@@ -89,7 +89,8 @@ Public Class CreateTests
         Assert.Equal("CONSULTANT", target.Tables("rt_company_type").Rows.Cast(Of DataRow).Single()("company_type"))
     End Sub
 
-    ' The settings switch COC, equipment and QC location writing on.
+    ' The settings switch COC, equipment and QC location writing on, and shape the COC id (the
+    ' sampler taken from the FieldSample section).
     <Fact>
     Public Sub Settings()
         Dim files() As String = {"Location_v5.txt", "Sample_v5.txt", "FieldSample_v5.txt", "COC_v5.txt"}
@@ -106,6 +107,11 @@ Public Class CreateTests
         Assert.Single(target.Tables("dt_coc_analysis").Rows)
         Assert.Equal("PUMP-1", target.Tables("dt_equipment").Rows(0)("equipment_code"))
         Assert.Equal("MW-1", Rows(target, "dt_sample", "sys_sample_code = 'S-4'").Single()("sys_loc_code"))
+
+        My.MySettings.Default("schemaCOCId") = "{SAMPLER}-{LOC}"
+        My.MySettings.Default("samplerResource") = "FieldSample_v5"
+        Dim efd As EddFormatDefinition = LoadData(files)
+        Assert.Equal("JD-mw-1", CType(efd.CustomHandler, WELVORAHandler).CreateCOCId("mw-1", "", "jd"))
     End Sub
 
 End Class
