@@ -58,13 +58,8 @@ Namespace EarthSoft.EDP
                 Next
             End If
             For Each spec As String In columns
-                Dim name_ As String = spec.Split("="c)(0).TrimStart("*"c)
-                Dim type As Type = GetType(String)
-                If name_.Contains(":") Then
-                    type = System.Type.GetType("System." & name_.Split(":"c)(1))
-                    name_ = name_.Split(":"c)(0)
-                End If
-                If Not target.Tables(name).Columns.Contains(name_) Then target.Tables(name).Columns.Add(name_, type)
+                Dim column As DataColumn = TypedColumn(spec.Split("="c)(0).TrimStart("*"c), False)
+                If Not target.Tables(name).Columns.Contains(column.ColumnName) Then target.Tables(name).Columns.Add(column)
             Next
         End Sub
 

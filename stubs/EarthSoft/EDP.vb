@@ -328,12 +328,24 @@ Namespace EarthSoft.EDP
             Return Format IsNot Nothing AndAlso Format.IsCommentRow(row)
         End Function
 
-        Friend Sub RaiseBeforeDataLoad()
+        ''' <summary>
+        ''' A loader's work: adds each row whole (no cell events), its values in the order of header,
+        ''' between BeforeDataLoad and AfterDataLoad. Columns the section lacks and empty values are
+        ''' left out.
+        ''' </summary>
+        Friend Sub LoadRows(ByVal header As IList(Of String), ByVal rows As IEnumerable(Of Object()))
             RaiseEvent BeforeDataLoad(Me)
-        End Sub
-
-        Friend Sub RaiseAfterDataLoad()
-            RaiseEvent AfterDataLoad(Me)
+            Try
+                For Each values As Object() In rows
+                    Dim items(Columns.Count - 1) As Object
+                    For i As Integer = 0 To Math.Min(header.Count, values.Length) - 1
+                        If Columns.Contains(header(i)) AndAlso values(i) IsNot Nothing AndAlso Not IsDBNull(values(i)) AndAlso values(i).ToString.Length > 0 Then items(Columns(header(i)).Ordinal) = values(i)
+                    Next
+                    Me.Rows.Add(items)
+                Next
+            Finally
+                RaiseEvent AfterDataLoad(Me)
+            End Try
         End Sub
     End Class
 

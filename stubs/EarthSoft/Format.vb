@@ -29,6 +29,7 @@ Namespace EarthSoft.EDP
             Dim efd As New EddFormatDefinition
             efd.Schema.Id = Path.GetFileName(schemaFile).Split("."c)(0)
             efd.DataSetName = efd.Schema.Id
+            Dim lookups As New List(Of String())
             For Each line As String In File.ReadAllLines(schemaFile)
                 Dim parts() As String = line.Split(ControlChars.Tab)
                 Select Case parts(0)
@@ -40,14 +41,14 @@ Namespace EarthSoft.EDP
                         efd.Tables.Add(table)
                     Case "relation"
                         efd.Relations.Add(New EddRelation(parts(1), {efd.Tables(parts(2)).Columns(parts(3))}, {efd.Tables(parts(4)).Columns(parts(5))}))
+                    Case "lookup"
+                        lookups.Add(parts)
                 End Select
             Next
+            ' Lookups view the reference values, so they are bound once those are read.
             ReadReference(efd.package, referenceFile)
-            For Each line As String In File.ReadAllLines(schemaFile)
-                Dim parts() As String = line.Split(ControlChars.Tab)
-                If parts(0) = "lookup" Then
-                    CType(efd.Tables(parts(1)).Columns(parts(2)), EddColumn).Lookup = New EddLookup(efd.package.Tables(parts(3)), parts(4))
-                End If
+            For Each parts() As String In lookups
+                CType(efd.Tables(parts(1)).Columns(parts(2)), EddColumn).Lookup = New EddLookup(efd.package.Tables(parts(3)), parts(4))
             Next
             Return efd
         End Function
@@ -56,13 +57,7 @@ Namespace EarthSoft.EDP
             Dim keys As New List(Of DataColumn)
             For Each word As String In spec.Split(" "c)
                 If word.Length = 0 Then Continue For
-                Dim name As String = word.TrimStart("*"c).TrimEnd("+"c)
-                Dim type As Type = GetType(String)
-                If name.Contains(":") Then
-                    type = System.Type.GetType("System." & name.Split(":"c)(1))
-                    name = name.Split(":"c)(0)
-                End If
-                Dim column As DataColumn = If(edd, New EddColumn(name, type), New DataColumn(name, type))
+                Dim column As DataColumn = TypedColumn(word.TrimStart("*"c).TrimEnd("+"c), edd)
                 If word.EndsWith("+") Then
                     column.DataType = GetType(Integer)
                     column.AutoIncrement = True
@@ -73,6 +68,15 @@ Namespace EarthSoft.EDP
             Next
             If keys.Count > 0 Then table.PrimaryKey = keys.ToArray
         End Sub
+
+        ''' <summary>
+        ''' A column from "name" (text) or "name:Type" (a System type).
+        ''' </summary>
+        Friend Shared Function TypedColumn(ByVal spec As String, ByVal edd As Boolean) As DataColumn
+            Dim parts() As String = spec.Split(":"c)
+            Dim type As Type = If(parts.Length > 1, System.Type.GetType("System." & parts(1)), GetType(String))
+            Return If(edd, New EddColumn(parts(0), type), New DataColumn(parts(0), type))
+        End Function
 
         Private Shared Sub ReadReference(ByVal package As DataSet, ByVal referenceFile As String)
             Dim table As DataTable = Nothing

@@ -8,6 +8,7 @@ Imports System.IO
 Imports System.IO.Compression
 Imports System.Data
 Imports System.Text
+Imports System.Linq
 Imports System.Collections.Generic
 
 Namespace EarthSoft.EDP.IO
@@ -25,25 +26,17 @@ Namespace EarthSoft.EDP.IO
 
         Friend Shared Function Load(ByVal reader As TextReader, ByVal table As EddTable, ByVal delimiter As Char, ByVal quote As Char) As Boolean
             If table Is Nothing Then Return False
-            Dim header() As String = Split(reader.ReadLine, delimiter, quote)
-            table.RaiseBeforeDataLoad()
-            Try
-                Dim line As String = reader.ReadLine
-                While line IsNot Nothing
-                    If line.Trim.Length > 0 Then
-                        Dim values() As String = Split(line, delimiter, quote)
-                        Dim items(table.Columns.Count - 1) As Object
-                        For i As Integer = 0 To Math.Min(header.Length, values.Length) - 1
-                            If values(i).Length > 0 Then items(table.Columns(header(i).Trim).Ordinal) = values(i)
-                        Next
-                        table.Rows.Add(items)
-                    End If
-                    line = reader.ReadLine
-                End While
-            Finally
-                table.RaiseAfterDataLoad()
-            End Try
+            Dim header() As String = Array.ConvertAll(Split(reader.ReadLine, delimiter, quote), Function(h) h.Trim)
+            table.LoadRows(header, Lines(reader, delimiter, quote))
             Return True
+        End Function
+
+        Private Shared Iterator Function Lines(ByVal reader As TextReader, ByVal delimiter As Char, ByVal quote As Char) As IEnumerable(Of Object())
+            Dim line As String = reader.ReadLine
+            While line IsNot Nothing
+                If line.Trim.Length > 0 Then Yield Split(line, delimiter, quote)
+                line = reader.ReadLine
+            End While
         End Function
 
         Private Shared Function Split(ByVal line As String, ByVal delimiter As Char, ByVal quote As Char) As String()
@@ -109,19 +102,8 @@ Namespace EarthSoft.EDP.IO
             data.ReadXml(filename)
             For Each table As DataTable In efd.Tables
                 If Not data.Tables.Contains(table.TableName) Then Continue For
-                Dim edd As EddTable = CType(table, EddTable)
-                edd.RaiseBeforeDataLoad()
-                Try
-                    For Each source As DataRow In data.Tables(table.TableName).Rows
-                        Dim items(table.Columns.Count - 1) As Object
-                        For Each column As DataColumn In source.Table.Columns
-                            If table.Columns.Contains(column.ColumnName) AndAlso Not source.IsNull(column) Then items(table.Columns(column.ColumnName).Ordinal) = source(column)
-                        Next
-                        table.Rows.Add(items)
-                    Next
-                Finally
-                    edd.RaiseAfterDataLoad()
-                End Try
+                Dim source As DataTable = data.Tables(table.TableName)
+                CType(table, EddTable).LoadRows(source.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToList, source.Rows.Cast(Of DataRow).Select(Function(r) r.ItemArray))
             Next
             Return True
         End Function
@@ -141,21 +123,20 @@ Namespace EarthSoft.EDP.IO
                     For i As Integer = 0 To reader.FieldCount - 1
                         header.Add(Convert.ToString(reader.GetValue(i)))
                     Next
-                    table.RaiseBeforeDataLoad()
-                    Try
-                        While reader.Read
-                            Dim items(table.Columns.Count - 1) As Object
-                            For i As Integer = 0 To header.Count - 1
-                                If table.Columns.Contains(header(i)) AndAlso reader.GetValue(i) IsNot Nothing Then items(table.Columns(header(i)).Ordinal) = Convert.ToString(reader.GetValue(i), Globalization.CultureInfo.InvariantCulture)
-                            Next
-                            table.Rows.Add(items)
-                        End While
-                    Finally
-                        table.RaiseAfterDataLoad()
-                    End Try
+                    table.LoadRows(header, Rows(reader))
                 Loop While reader.NextResult
             End Using
             Return True
+        End Function
+
+        Private Shared Iterator Function Rows(ByVal reader As ExcelDataReader.IExcelDataReader) As IEnumerable(Of Object())
+            While reader.Read
+                Dim values(reader.FieldCount - 1) As Object
+                For i As Integer = 0 To values.Length - 1
+                    values(i) = If(reader.GetValue(i) Is Nothing, Nothing, Convert.ToString(reader.GetValue(i), Globalization.CultureInfo.InvariantCulture))
+                Next
+                Yield values
+            End While
         End Function
     End Class
 
