@@ -8,7 +8,8 @@ Public Module Program
 
     ''' <summary>
     ''' Loads the format, creates the handler as the processor does and opens each file (the
-    ''' section is the last dot-separated part of the file's name), then runs the check pass.
+    ''' section is the last dot-separated part of the file's name), reporting a file that cannot be
+    ''' opened and going on, then runs the check pass.
     ''' </summary>
     Public Function Load(ByVal ParamArray files() As String) As EddFormatDefinition
         Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
@@ -21,7 +22,11 @@ Public Module Program
         For Each file As String In files
             Dim name As String = Path.GetFileNameWithoutExtension(file)
             efd.EddFilename = file
-            handler.Open(file, efd, name.Substring(name.LastIndexOf("."c) + 1))
+            Try
+                handler.Open(file, efd, name.Substring(name.LastIndexOf("."c) + 1))
+            Catch ex As Exception
+                EarthSoft.Common.Message.Show(ex)
+            End Try
         Next
         efd.Check()
         Return efd

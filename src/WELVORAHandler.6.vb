@@ -271,9 +271,9 @@ Partial Public Class WELVORAHandler
     End Sub
 
     Private Sub ERR08(ByVal e As System.Data.DataColumnChangeEventArgs, ByVal date_field As String, ByVal relation As EddRelation)
-        ' With no sample rows there is no parent to compare against, so any DateConflict already
-        ' on the row stays as it is.
-        If Sample.Rows.Count <= 0 Then Exit Sub
+        ' With no rows in the relation's parent table there is no parent to compare against, so
+        ' any DateConflict already on the row stays as it is.
+        If relation.ParentTable.Rows.Count <= 0 Then Exit Sub
 
         With e.Row
             Try

@@ -5,7 +5,8 @@ Imports Xunit
 
 Public Class CheckTests
 
-    ' Job 1: the format loads, the handler binds every section and its checks are hooked.
+    ' Job 1: the format loads, the handler binds every section and its checks are hooked; with
+    ' no database the wqx reference values stay.
     <Fact>
     Public Sub LoadFormat()
         Dim efd As EddFormatDefinition = Program.Load()
@@ -14,6 +15,9 @@ Public Class CheckTests
         Dim row As DataRow = efd.Tables("Location_v5").Rows.Add("L-1")
         row("data_provider") = "UNKNOWN"
         Assert.Contains(EddErrors.Err54, Codes(row, "data_provider"))
+        Dim sample As DataRow = efd.Tables("Sample_v5").Rows.Add("S-9")
+        sample("sample_type_code") = "WQS"
+        Assert.Empty(Codes(sample, "sample_type_code"))
     End Sub
 
     ' Job 2: text, csv, zip, xml and workbook files open through the handler; Access databases
@@ -39,6 +43,20 @@ Public Class CheckTests
         Assert.False(efd.CustomHandler.Open("edd.mdb", efd))
     End Sub
 
+    ' Job 2: the load enters the cells of the rows it adds, so load-time rules run (datum codes
+    ' padded); a row whose key is given twice and a missing file are reported and the rest loads.
+    <Fact>
+    Public Sub LoadAsTheProcessorDoes()
+        Dim file As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName, "Location_v5.txt")
+        System.IO.File.WriteAllText(file, "sys_loc_code" & vbTab & "horz_datum_code" & vbTab & "elev_datum_code" & vbLf & "MW-1" & vbTab & "7" & vbTab & "12" & vbLf & "MW-1" & vbTab & vbTab & vbLf & "MW-2" & vbTab & vbTab & vbLf)
+        Dim efd As EddFormatDefinition = Program.Load(file, Data("missing.Well_v5.txt"), Data("Task_v5.txt"))
+        Dim rows As DataRowCollection = efd.Tables("Location_v5").Rows
+        Assert.Equal({"007", "012"}, {rows(0)("horz_datum_code"), rows(0)("elev_datum_code")})
+        Assert.Equal("MW-2", rows(1)("sys_loc_code"))
+        Assert.Single(efd.Tables("Task_v5").Rows)
+        Assert.NotEmpty(efd.ErrorList)
+    End Sub
+
     ' Job 3: a refused data provider is flagged and cleared when mended; the county fills the
     ' state; comment rows are not checked; data provider and task rows tie the sections' codes to
     ' them, and deleting the last one unties them.
@@ -53,9 +71,15 @@ Public Class CheckTests
         rows(2)("data_provider") = "ACME"
         Assert.Empty(Codes(rows(2), "data_provider"))
 
+        Assert.Empty(Codes(rows(2), "task_code"))
+
         efd = LoadData("Location_v5.txt", "DataProvider_v5.txt", "Task_v5.txt")
-        Assert.True(efd.Relations.Contains("FK_data_provider_Location_v5_data_provider"))
-        Assert.True(efd.Relations.Contains("FK_task_code_Location_v5_task_code"))
+        rows = efd.Tables("Location_v5").Rows
+        Assert.Contains(EddErrors.Err65, Codes(rows(2), "data_provider"))
+        Assert.Equal({EddErrors.Err65}, Codes(rows(2), "task_code"))
+        Assert.Empty(Codes(rows(1), "task_code"))
+        rows(2)("data_provider") = "BETA"
+        Assert.DoesNotContain(EddErrors.Err65, Codes(rows(2), "data_provider"))
         efd.Tables("Task_v5").Rows(0).Delete()
         Assert.False(efd.Relations.Contains("FK_task_code_Location_v5_task_code"))
     End Sub
@@ -114,6 +138,8 @@ Public Class CheckTests
         Dim results As DataRowCollection = efd.Tables("TestResultQC_v5").Rows
         Assert.Contains(EddErrors.Err101, Codes(results(1), "result_unit"))
         Assert.Empty(Codes(results(0), "result_unit"))
+        results(0)("sys_sample_code") = "S-9"
+        Assert.Contains(EddErrors.Err65, Codes(results(0), "sys_sample_code"))
     End Sub
 
     ' Job 7: a water level that was not measured must have no depth and a remark.
@@ -127,14 +153,18 @@ Public Class CheckTests
     End Sub
 
     ' Job 8: a vapour intrusion sample with a tracer test needs the seal, an air sample its
-    ' duration.
+    ' duration; a result analysed before its VI sample was taken conflicts (no Sample_v5 rows).
     <Fact>
     Public Sub VaporIntrusionChecks()
-        Dim row As DataRow = LoadData("VI_Samples_v5.txt").Tables("VI_Samples_v5").Rows(0)
+        Dim efd As EddFormatDefinition = LoadData("VI_Samples_v5.txt")
+        Dim row As DataRow = efd.Tables("VI_Samples_v5").Rows(0)
         Assert.Contains(EddErrors.Err112, Codes(row, "seal_adequate_yn"))
         Assert.Contains(EddErrors.Err110, Codes(row, "sample_duration"))
         row("tracer_test_conducted_yn") = "N"
         Assert.Empty(Codes(row, "seal_adequate_yn"))
+        Dim result As DataRow = efd.Tables("VI_TestResultsQC_v5").Rows.Add("VS-1")
+        result("analysis_date") = "2026-01-15"
+        Assert.Contains(EddErrors.DateConflict, Codes(result, "analysis_date"))
     End Sub
 
     ' The slips mended in the rules: each gives the result its text describes.
@@ -143,7 +173,7 @@ Public Class CheckTests
         Dim efd As EddFormatDefinition = LoadData("Task_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt")
         Dim chemistry As DataRow = efd.Tables("BasicChemistry_v5").Rows.Add("C-1")
         chemistry("task_code") = "T-9"
-        Assert.Equal(New EddErrors() {EddErrors.Err126}, Codes(chemistry, "task_code"))
+        Assert.Contains(EddErrors.Err126, Codes(chemistry, "task_code"))
         chemistry("task_code") = "T-1"
         Assert.Empty(Codes(chemistry, "task_code"))
 

@@ -33,9 +33,11 @@ Public Class DatabaseTests
         Dim efd As EddFormatDefinition = Program.Load()
         Assert.Equal("DB-0001", efd.package.Tables("dt_facility").Rows.Cast(Of DataRow).Single()("facility_code"))
 
-        efd.package.Tables("rt_sample_type").Rows.Add("WQ", "N", "NF", "WQX")
-        efd.CustomHandler.AddDataHandlers(efd)
-        Assert.Null(efd.package.Tables("rt_sample_type").Rows.Find("WQ"))
+        Dim sample As DataRow = efd.Tables("Sample_v5").Rows.Add("S-9")
+        sample("sample_type_code") = "WQS"
+        sample("sample_matrix_code") = "WQM"
+        Assert.Equal({EddErrors.Err69}, Codes(sample, "sample_type_code"))
+        Assert.Equal({EddErrors.Err69}, Codes(sample, "sample_matrix_code"))
         Assert.NotNull(efd.package.Tables("rt_sample_type").Rows.Find("N"))
     End Sub
 

@@ -260,6 +260,8 @@ Namespace EarthSoft.EDP
         ''' The base text of a code the handler gives none for.
         ''' </summary>
         Public Overridable Function ErrorMessage(ByVal err As EddErrors) As String
+            If err = EddErrors.Err65 Then Return "Error: The value has no parent row."
+            If err = EddErrors.Err69 Then Return "Error: The value is not among the reference values."
             If err > 1000 Then Return String.Format("Error: {0}.", err.ToString.Replace("_", " "))
             Return String.Format("Error: Rule {0} is not met.", err)
         End Function
@@ -329,23 +331,67 @@ Namespace EarthSoft.EDP
         End Function
 
         ''' <summary>
-        ''' A loader's work: adds each row whole (no cell events), its values in the order of header,
-        ''' between BeforeDataLoad and AfterDataLoad. Columns the section lacks and empty values are
-        ''' left out.
+        ''' A loader's work: adds each row whole, its values in the order of header, then enters the
+        ''' cells of the added rows, all between BeforeDataLoad and AfterDataLoad. Columns the
+        ''' section lacks and empty values are left out; a row that cannot be added (a key given
+        ''' twice) is reported and the load goes on.
         ''' </summary>
         Friend Sub LoadRows(ByVal header As IList(Of String), ByVal rows As IEnumerable(Of Object()))
             RaiseEvent BeforeDataLoad(Me)
             Try
+                Dim added As New List(Of DataRow)
                 For Each values As Object() In rows
                     Dim items(Columns.Count - 1) As Object
                     For i As Integer = 0 To Math.Min(header.Count, values.Length) - 1
                         If Columns.Contains(header(i)) AndAlso values(i) IsNot Nothing AndAlso Not IsDBNull(values(i)) AndAlso values(i).ToString.Length > 0 Then items(Columns(header(i)).Ordinal) = values(i)
                     Next
-                    Me.Rows.Add(items)
+                    Try
+                        added.Add(Me.Rows.Add(items))
+                    Catch ex As Exception
+                        EarthSoft.Common.Message.Show(ex)
+                    End Try
                 Next
+                added.ForEach(AddressOf Enter)
             Finally
                 RaiseEvent AfterDataLoad(Me)
             End Try
+        End Sub
+
+        ''' <summary>
+        ''' Enters every cell of a row again, as the processor does when it checks a row, so each
+        ''' column's checks run on the whole row. Comment rows are not checked.
+        ''' </summary>
+        Friend Sub Enter(ByVal row As DataRow)
+            If IsCommentRow(row) Then Return
+            For Each column As DataColumn In Columns
+                If Not column.AutoIncrement Then row(column) = row(column)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' After the handler's checks, the processor's own on the cell: a value its column's lookup
+        ''' does not hold (in the lookup's column of the cell's name, else its sort key) gets
+        ''' Err69; a value of a relation's child column with no parent row gets Err65. An empty
+        ''' value gets neither.
+        ''' </summary>
+        Protected Overrides Sub OnColumnChanged(ByVal e As DataColumnChangeEventArgs)
+            MyBase.OnColumnChanged(e)
+            If DataSet Is Nothing OrElse e.Row.RowState = DataRowState.Detached Then Return
+            Dim value As String = e.Row(e.Column).ToString
+            Dim lookup As EddLookup = TryCast(e.Column, EddColumn)?.Lookup
+            If lookup IsNot Nothing Then
+                Dim key As String = If(lookup.Table.Columns.Contains(e.Column.ColumnName), e.Column.ColumnName, lookup.Sort)
+                SetCode(e, EddErrors.Err69, value.Length > 0 AndAlso lookup.Table.Select(String.Format("[{0}] = '{1}'", key, value.Replace("'", "''"))).Length = 0)
+            End If
+            For Each relation As DataRelation In DataSet.Relations
+                If relation.ChildColumns.Length = 1 AndAlso relation.ChildColumns(0) Is e.Column Then SetCode(e, EddErrors.Err65, value.Length > 0 AndAlso e.Row.GetParentRows(relation).Length = 0)
+            Next
+        End Sub
+
+        Private Shared Sub SetCode(ByVal e As DataColumnChangeEventArgs, ByVal code As EddErrors, ByVal isSet As Boolean)
+            Dim codes As New EddError(e.Row.GetColumnError(e.Column), Nothing)
+            If isSet Then codes.Add(code) Else codes.Remove(code)
+            e.Row.SetColumnError(e.Column, codes.ToString)
         End Sub
     End Class
 

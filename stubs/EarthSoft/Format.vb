@@ -111,17 +111,13 @@ Namespace EarthSoft.EDP
         End Function
 
         ''' <summary>
-        ''' The processor's check pass: every cell of every loaded row is entered again, section
-        ''' by section in the format's order, so each column's checks run on the whole row. Comment
-        ''' rows are not checked.
+        ''' The processor's check pass, once all files are open: every cell of every loaded row is
+        ''' entered again, section by section in the format's order.
         ''' </summary>
         Public Sub Check()
-            For Each table As DataTable In Tables
+            For Each table As EddTable In Tables
                 For Each row As DataRow In table.Rows
-                    If row.RowState = DataRowState.Deleted OrElse IsCommentRow(row) Then Continue For
-                    For Each column As DataColumn In table.Columns
-                        If Not column.AutoIncrement Then row(column) = row(column)
-                    Next
+                    If row.RowState <> DataRowState.Deleted Then table.Enter(row)
                 Next
             Next
         End Sub

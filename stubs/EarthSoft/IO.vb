@@ -2,8 +2,8 @@
 ' tab-delimited (or comma-delimited and quoted) with a header row of column names; a zip or .edd
 ' holds one such text entry a section, named by the section; XML is a DataSet's XML; a workbook
 ' holds a sheet per section. Access databases (.mdb) cannot be read here: their loader says so.
-' Each loader adds the rows whole (no cell events) and raises BeforeDataLoad and AfterDataLoad around
-' the load; the checks run in the processor's check pass (EddFormatDefinition.Check).
+' Each loader adds the rows whole, then enters their cells (EddTable.LoadRows), between
+' BeforeDataLoad and AfterDataLoad; the check pass (EddFormatDefinition.Check) runs once all files are open.
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Data
