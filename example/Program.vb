@@ -82,9 +82,10 @@ Public Module Program
                     Return 1
                 End If
                 For Each table As DataTable In efd.Create(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WELVORA.create.txt"), 1).Tables
-                    If table.Rows.Count = 0 Then Continue For
+                    Dim written() As DataRow = table.Select("", "", DataViewRowState.Added)
+                    If written.Length = 0 Then Continue For
                     Console.WriteLine("{0}{1}{2}", table.TableName, vbLf, String.Join(vbTab, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)))
-                    For Each row As DataRow In table.Rows
+                    For Each row As DataRow In written
                         Console.WriteLine(String.Join(vbTab, row.ItemArray))
                     Next
                 Next

@@ -25,28 +25,35 @@ Public Class CreateTests
     End Function
 
     ' A new sample gets a sample id from the database; its results find it, and each result
-    ' row carries the id of its test (a field result through GetResultTestID).
+    ' row carries the id of its test (a field result through GetResultTestID); two results of
+    ' one test write that test once.
     <Fact>
     Public Sub Ids()
-        Dim target As DataSet = Create(LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt", "FieldResults_v5.txt"))
+        Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt", "FieldResults_v5.txt")
+        Dim results As DataTable = efd.Tables("TestResultQC_v5")
+        results.Rows.InsertAt(results.NewRow, 1)
+        results.Rows(1).ItemArray = results.Rows(0).ItemArray
+        results.Rows(1)("cas_rn") = "108-88-3"
+        Dim target As DataSet = Create(efd)
         Dim sampleId As Integer = CInt(Rows(target, "dt_sample", "sys_sample_code = 'S-1'").Single()("sample_id"))
         Assert.True(sampleId >= 1000)
         Dim labTest As DataRow = Rows(target, "dt_test", "analytic_method = 'SW8260' and sample_id = " & sampleId).Single()
-        Assert.Equal(labTest("test_id"), Rows(target, "dt_result", "cas_rn = '71-43-2'")(0)("test_id"))
+        Assert.Equal({"71-43-2", "108-88-3"}, Rows(target, "dt_result", "test_id = " & labTest("test_id").ToString).Select(Function(r) r("cas_rn")))
         Dim fieldTest As DataRow = Rows(target, "dt_test", "analytic_method = 'FIELD MEASURE'").Single()
         Assert.Equal(sampleId, fieldTest("sample_id"))
         Assert.Equal(fieldTest("test_id"), Rows(target, "dt_result", "cas_rn = 'PH'").Single()("test_id"))
     End Sub
 
-    ' A sample already in the database is not written again.
+    ' A sample already in the database is not written again; its results take its id.
     <Fact>
     Public Sub NewRecordChecks()
         Dim db As New EarthSoft.Common.Data.Connection(Environment.GetEnvironmentVariable("WELVORA_TEST_DB"), 1, EarthSoft.Common.Data.Connection.SecurityModes.Unrestricted)
         db.ExecuteScalar("insert into dt_sample values (5, 1, 'S-2', '2026-01-05')")
         Try
-            Dim target As DataSet = Create(LoadData("Location_v5.txt", "Sample_v5.txt"))
-            Assert.Empty(Rows(target, "dt_sample", "sys_sample_code = 'S-2'"))
+            Dim target As DataSet = Create(LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt"))
+            Assert.Empty(target.Tables("dt_sample").Select("sys_sample_code = 'S-2'", "", DataViewRowState.Added))
             Assert.Single(Rows(target, "dt_sample", "sys_sample_code = 'S-1'"))
+            Assert.Single(Rows(target, "dt_test", "sample_id = 5"))
         Finally
             db.ExecuteScalar("delete from dt_sample")
         End Try

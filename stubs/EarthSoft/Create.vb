@@ -1,9 +1,12 @@
 ' Stand-in for the EDD processor's create step (EarthSoft.EDP): it writes the loaded EDD rows into
 ' target rows, as the format's create mapping says, calling the handler's gate and value
 ' functions by name. The target rows go into a DataSet of their own (the rows the processor would
-' commit to the database), which also holds the target tables the functions look into. Each
-' target row gets the facility id of the connection and the batch number; the ids a row's key
+' commit to the database, in the Added state), which also holds the target tables the functions
+' look into and the facility's samples of the database (unchanged), which the EDD's rows refer to.
+' Each target row gets the facility id of the connection and the batch number; the ids a row's key
 ' functions give are handed to the same EDD row's other target rows where their function gives -1.
+' A target row equal to one already written to its table (the id it numbers aside) is that
+' record: it is not written again, and that row's id is handed on.
 Imports System.IO
 Imports System.Data
 Imports System.Reflection
@@ -30,6 +33,10 @@ Namespace EarthSoft.EDP
                     AddTargetTable(target, parts(2), Words(parts(4)), True)
                 End If
             Next
+            If package.Connection IsNot Nothing AndAlso target.Tables.Contains("dt_sample") Then
+                package.Connection.Fill(target, "dt_sample", "select * from dt_sample where facility_id = @p0", New Object() {package.Connection.FacilityId})
+                target.Tables("dt_sample").AcceptChanges()
+            End If
             ' Sections are written in the order the mapping first names them, so parents come first.
             For Each section As String In maps.ConvertAll(Function(m) m(1)).Distinct
                 For Each row As DataRow In Tables(section).Rows
@@ -67,6 +74,7 @@ Namespace EarthSoft.EDP
             Dim targetRow As DataRow = table.NewRow
             If package.Connection IsNot Nothing Then targetRow("facility_id") = package.Connection.FacilityId
             targetRow("ebatch") = ebatch
+            Dim numbered As String = Nothing
             If gate <> "-" Then
                 For Each part As String In gate.Split("&"c)
                     If Not CBool(CallHandler(part, eddRow, targetRow)) Then Return
@@ -89,6 +97,7 @@ Namespace EarthSoft.EDP
                 If isId AndAlso Equals(value, -1) Then
                     value = If(table.Rows.Count = 0, 0, CInt(table.Compute("max(" & name & ")", ""))) + 1
                     ids(name) = value
+                    numbered = name
                 ElseIf Equals(value, -1) AndAlso ids.ContainsKey(name) Then
                     value = ids(name)
                 ElseIf isId Then
@@ -97,7 +106,12 @@ Namespace EarthSoft.EDP
                 If value Is Nothing OrElse (TypeOf value Is Date AndAlso CDate(value) = Date.MinValue) OrElse (TypeOf value Is String AndAlso CStr(value).Length = 0) Then value = DBNull.Value
                 targetRow(name) = value
             Next
-            table.Rows.Add(targetRow)
+            Dim same As DataRow = table.Select("", "", DataViewRowState.Added).FirstOrDefault(Function(r) table.Columns.Cast(Of DataColumn).All(Function(c) c.ColumnName = numbered OrElse Equals(r(c), targetRow(c))))
+            If same Is Nothing Then
+                table.Rows.Add(targetRow)
+            ElseIf numbered IsNot Nothing Then
+                ids(numbered) = same(numbered)
+            End If
         End Sub
 
         Private Function HandlerMethod(ByVal name As String) As MethodInfo

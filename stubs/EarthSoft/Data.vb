@@ -67,7 +67,17 @@ Namespace EarthSoft.Common.Data
         End Sub
 
         Public Sub Fill(ByVal data As DataSet, ByVal table As String, ByVal sql As String)
+            Fill(data, table, sql, New Object() {})
+        End Sub
+
+        ''' <summary>
+        ''' The processor's own fills: the values stand in the SQL as parameters @p0, @p1, ...
+        ''' </summary>
+        Friend Sub Fill(ByVal data As DataSet, ByVal table As String, ByVal sql As String, ByVal values() As Object)
             Using connection As NpgsqlConnection = Open(), adapter As New NpgsqlDataAdapter(sql, connection)
+                For i As Integer = 0 To values.Length - 1
+                    adapter.SelectCommand.Parameters.AddWithValue("p" & i, values(i))
+                Next
                 adapter.Fill(data, table)
             End Using
         End Sub
