@@ -122,10 +122,10 @@ Public Class SignSubmitTests
 
         programs.Value = "TANKS"
         Assert.True(facilities.Enabled)
-        Assert.Equal({"DE-0003"}, facilities.Items.Cast(Of String))
+        Assert.Equal({"DE-0003  Seaford Tank Farm"}, facilities.Items.Cast(Of String))
         facilities.Value = "DE-0003"
         programs.Value = "SIRS"
-        Assert.Equal({"DE-0002", "DE-0001"}, facilities.Items.Cast(Of String))
+        Assert.Equal({"DE-0002  Dover Plant", "DE-0001  Wilmington Yard"}, facilities.Items.Cast(Of String))
         Assert.Equal(String.Empty, facilities.Text)
         form.Close()
     End Sub

@@ -1,5 +1,5 @@
 ' Stand-in for Infragistics.Win.UltraWinGrid: the drop-down UltraCombo on a WinForms ComboBox
-' (it binds a DataTable, lists the rows by ValueMember, sorts and filters them), its layout
+' (it binds a DataTable, lists the rows by their visible columns, sorts and filters them), its layout
 ' objects as plain properties, and the grid's cell, row and column objects over a DataRow that
 ' the handler reaches late-bound from the processor's grid events.
 Imports System.Data
@@ -197,7 +197,8 @@ Namespace Infragistics.Win.UltraWinGrid
 
     ''' <summary>
     ''' A drop-down of a table's rows. The list shows the rows that pass the filters, in the sorted
-    ''' order, by their ValueMember column (the first column when none is set). Value stays as it
+    ''' order, by the values of their visible columns (laid out anew as the list opens); Value is
+    ''' the ValueMember column's (the first column when none is set). Value stays as it
     ''' was set or picked even when a filter hides its row, as the grid's combo keeps it.
     ''' </summary>
     Public Class UltraCombo
@@ -277,12 +278,18 @@ Namespace Infragistics.Win.UltraWinGrid
             Dim view As New DataView(_dataSource, String.Join(" AND ", Filters), Sort, DataViewRowState.CurrentRows)
             Items.Clear()
             _values.Clear()
+            Dim shown As List(Of UltraGridColumn) = DisplayLayout.Band.Columns.FindAll(Function(c) Not c.Hidden)
             For Each row As DataRowView In view
                 _values.Add(row(ValueMember))
-                Items.Add(row(ValueMember).ToString)
+                Items.Add(String.Join("  ", shown.ConvertAll(Function(c) row(c.Key).ToString)))
             Next
             SelectedIndex = _values.FindIndex(Function(v) Equals(v.ToString, Text))
             _rebuilding = False
+        End Sub
+
+        Protected Overrides Sub OnDropDown(ByVal e As EventArgs)
+            Rebuild()
+            MyBase.OnDropDown(e)
         End Sub
 
         Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)

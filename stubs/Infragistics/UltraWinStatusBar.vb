@@ -54,6 +54,7 @@ Namespace Infragistics.Win.UltraWinStatusBar
             Set(ByVal value As Boolean)
                 _label.Available = value
                 ProgressBarInfo.Bar.Available = value
+                Item.Owner?.PerformLayout()
             End Set
         End Property
 
