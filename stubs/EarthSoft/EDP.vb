@@ -211,6 +211,15 @@ Namespace EarthSoft.EDP
             Return _codes.Contains(err)
         End Function
 
+        ''' <summary>
+        ''' Adds a code to a cell's error text, or removes it.
+        ''' </summary>
+        Friend Shared Sub SetCode(ByVal row As DataRow, ByVal column As DataColumn, ByVal err As EddErrors, ByVal isSet As Boolean)
+            Dim codes As New EddError(row.GetColumnError(column), Nothing)
+            If isSet Then codes.Add(err) Else codes.Remove(err)
+            row.SetColumnError(column, codes.ToString)
+        End Sub
+
         Public Overrides Function ToString() As String
             Return String.Join(";", _codes.ConvertAll(Function(c) CInt(c).ToString))
         End Function
@@ -289,9 +298,7 @@ Namespace EarthSoft.EDP
         End Sub
 
         Protected Sub AddError(ByVal row As DataRow, ByVal column As DataColumn, ByVal err As EddErrors)
-            Dim codes As New EddError(row.GetColumnError(column), Me)
-            codes.Add(err)
-            row.SetColumnError(column, codes.ToString)
+            EddError.SetCode(row, column, err, True)
         End Sub
 
         Protected Sub RemoveError(ByVal row As DataRow, ByVal err As EddErrors)
@@ -301,9 +308,7 @@ Namespace EarthSoft.EDP
         End Sub
 
         Protected Sub RemoveError(ByVal row As DataRow, ByVal column As DataColumn, ByVal err As EddErrors)
-            Dim codes As New EddError(row.GetColumnError(column), Me)
-            codes.Remove(err)
-            row.SetColumnError(column, codes.ToString)
+            EddError.SetCode(row, column, err, False)
         End Sub
     End Class
 
@@ -381,17 +386,11 @@ Namespace EarthSoft.EDP
             Dim lookup As EddLookup = TryCast(e.Column, EddColumn)?.Lookup
             If lookup IsNot Nothing Then
                 Dim key As String = If(lookup.Table.Columns.Contains(e.Column.ColumnName), e.Column.ColumnName, lookup.Sort)
-                SetCode(e, EddErrors.Err69, value.Length > 0 AndAlso lookup.Table.Select(String.Format("[{0}] = '{1}'", key, value.Replace("'", "''"))).Length = 0)
+                EddError.SetCode(e.Row, e.Column, EddErrors.Err69, value.Length > 0 AndAlso lookup.Table.Select(String.Format("[{0}] = '{1}'", key, value.Replace("'", "''"))).Length = 0)
             End If
             For Each relation As DataRelation In DataSet.Relations
-                If relation.ChildColumns.Length = 1 AndAlso relation.ChildColumns(0) Is e.Column Then SetCode(e, EddErrors.Err65, value.Length > 0 AndAlso e.Row.GetParentRows(relation).Length = 0)
+                If relation.ChildColumns.Length = 1 AndAlso relation.ChildColumns(0) Is e.Column Then EddError.SetCode(e.Row, e.Column, EddErrors.Err65, value.Length > 0 AndAlso e.Row.GetParentRows(relation).Length = 0)
             Next
-        End Sub
-
-        Private Shared Sub SetCode(ByVal e As DataColumnChangeEventArgs, ByVal code As EddErrors, ByVal isSet As Boolean)
-            Dim codes As New EddError(e.Row.GetColumnError(e.Column), Nothing)
-            If isSet Then codes.Add(code) Else codes.Remove(code)
-            e.Row.SetColumnError(e.Column, codes.ToString)
         End Sub
     End Class
 
