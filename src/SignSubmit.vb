@@ -1,4 +1,4 @@
-Imports System.IO
+﻿Imports System.IO
 Imports EarthSoft.Common
 Imports EarthSoft.EDP
 Imports log4net
@@ -296,10 +296,12 @@ Public Class SignSubmit
         statusStrip.Panels("statusText").Text = String.Empty
 
         ' Fields are prefilled only when the flag is "True", and the user name only when the
-        ' stored password is non-empty.
+        ' stored password is non-empty. The stored value is already the hash, so the Tag marks it
+        ' to be signed with unchanged.
         If u.GetValue(prefix & "_SignedEDDSaveChecked", String.Empty) = "True" Then
             Dim savedPwd As String = u.GetValue(prefix & "_SignedEDDPassword", String.Empty)
-            txtPassword.Text = Encryption.DecryptStringBase64(savedPwd)
+            txtPassword.Text = savedPwd
+            txtPassword.Tag = savedPwd
             If txtPassword.Text.Length > 0 Then
                 txtUser.Text = u.GetValue(prefix & "_SignedEDDUser", String.Empty)
                 chkSavePassword.Checked = True

@@ -223,11 +223,12 @@ Partial Public Class WELVORAHandler
 
     ''' <summary>
     ''' A bulk load fills a table without the per-cell checks in other tables seeing the new rows.
-    ''' So each loaded table triggers a re-check of the tables whose rules depend on it.
+    ''' So each loaded table triggers a re-check of the tables whose rules depend on it. Location
+    ''' rows are taken through Select, which leaves out rows marked deleted.
     ''' </summary>
     Private Sub AfterDataLoad(ByVal eddTable As EarthSoft.EDP.EddTable)
         If eddTable.TableName = Me.Location.TableName Then
-            For Each row As DataRow In Me.Location.Rows
+            For Each row As DataRow In Me.Location.Select()
                 ' The event args are built with the current loc_type as the proposed value, so
                 ' each check runs as if that cell had just been re-entered with the same value.
                 ERR151(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row("loc_type")))
@@ -238,13 +239,13 @@ Partial Public Class WELVORAHandler
         ' Loading wells changes nothing in Location, so the Location rows are passed through
         ' ERR151 again to reflect the new wells.
         If eddTable.TableName = Me.Well.TableName Then
-            For Each row As DataRow In Me.Location.Rows
+            For Each row As DataRow In Me.Location.Select()
                 ERR151(New DataColumnChangeEventArgs(row, Me.Location.Columns("loc_type"), row("loc_type")))
             Next
         End If
 
         If eddTable.TableName = Me.BasicWell.TableName Then
-            For Each row As DataRow In Me.Location.Rows
+            For Each row As DataRow In Me.Location.Select()
                 ERR151(New DataColumnChangeEventArgs(row, Me.Location.Columns("loc_type"), row("loc_type")))
             Next
 
@@ -254,7 +255,7 @@ Partial Public Class WELVORAHandler
         End If
 
         If eddTable.TableName = Me.VI_Locations.TableName Then
-            For Each row As DataRow In Me.Location.Rows
+            For Each row As DataRow In Me.Location.Select()
                 ERR152(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row("loc_type")))
             Next
         End If
@@ -384,7 +385,9 @@ Partial Public Class WELVORAHandler
                 ERR06(e)
                 ERR88(e)
                 ERR150(e)
-                ConvertCoord(e)
+                If _DoConversion = True Then
+                    ConvertCoord(e)
+                End If
             Case "data_provider"
                 ERR54(e)
                 ERR86(e)

@@ -66,15 +66,15 @@ Partial Public Class WELVORAHandler
     Private Sub GridRefreshRowDeleted(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs)
         Dim row As DataRow
         ' Runs ERR151 again for the loc_type of every remaining location row after a delete, so
-        ' its result reflects the current rows.
-        For Each row In CType(Location, DataTable).Rows
+        ' its result reflects the current rows; Select leaves out rows marked deleted.
+        For Each row In CType(Location, DataTable).Select()
             ERR151(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row.Item("loc_type")))
         Next
     End Sub
     Private Sub GridRefreshTableCleared(ByVal sender As Object, ByVal e As System.Data.DataTableClearEventArgs)
         Dim row As DataRow
         ' Same as after a delete, run when the table is cleared.
-        For Each row In CType(Location, DataTable).Rows
+        For Each row In CType(Location, DataTable).Select()
             ERR151(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row.Item("loc_type")))
         Next
     End Sub
@@ -154,7 +154,7 @@ Partial Public Class WELVORAHandler
                     curTestAlternateKey.column_number = "NA"
                 Case Else
                     curTestAlternateKey.analytic_method = eddRow("lab_anl_method_name").ToString()
-                    curTestAlternateKey.analysis_date = eddRow("analysis_date").ToString()
+                    If Not eddRow.IsNull("analysis_date") Then curTestAlternateKey.analysis_date = eddRow("analysis_date").ToString()
                     curTestAlternateKey.fraction = eddRow("fraction").ToString
                     curTestAlternateKey.test_type = eddRow("test_type").ToString
                     curTestAlternateKey.column_number = eddRow("column_number").ToString

@@ -41,6 +41,7 @@ Partial Public Class WELVORAHandler
             Case "cas_rn"
                 ERR14(e)
             Case "chemical_name"
+                PopulateCasRn(e)
             Case "counting_error"
                 ERR04(e)
                 ERR32(e)
@@ -225,9 +226,9 @@ Partial Public Class WELVORAHandler
                 If _DoConversion Then ConvertCoord(e)
             Case "coord_sys_desc"
                 ERR06(e)
-                ' Unlike a coordinate edit, a change of coordinate system always converts,
-                ' whatever _DoConversion holds.
-                ConvertCoord(e)
+                ' Like a coordinate edit, a change of coordinate system converts only when
+                ' _DoConversion is set.
+                If _DoConversion Then ConvertCoord(e)
             Case "depth_to_bottom_of_screen", "depth_to_top_of_screen"
                 ERR28(e)
             Case "horz_datum_code"

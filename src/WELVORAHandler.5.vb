@@ -68,9 +68,9 @@ Partial Public Class WELVORAHandler
                 ERR06(e)
                 ERR88(e)
                 ERR150(e)
-                ' Unlike the other coordinate cases, a coord_sys_desc change always calls
-                ' ConvertCoord, whatever _DoConversion is set to.
-                ConvertCoord(e)
+                ' Like the other coordinate cases, a coord_sys_desc change calls ConvertCoord
+                ' only when _DoConversion is set.
+                If _DoConversion Then ConvertCoord(e)
             Case "data_provider" 'ERR86
                 ERR86(e)
             Case "loc_type" 'ERR78
@@ -185,6 +185,7 @@ Partial Public Class WELVORAHandler
             Case "cas_rn" 'ERR14
                 ERR14(e)
             Case "chemical_name"
+                PopulateCasRn(e)
             Case "counting_error"
                 ERR04(e)
                 ERR32(e)

@@ -41,7 +41,7 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR52(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             ' Sample types of class NF or NFQ require a sample_method.
-            If .IsNull("sample_method") AndAlso Not .IsNull("sample_type_code") AndAlso _formatDefinition.Package.Tables("rt_sample_type").Select(String.Format("sample_type_code='{0}' and (sample_type_class='NF' or sample_type_class='NFQ')", .Item("sample_type_code").ToString())).Length > 0 Then
+            If .IsNull("sample_method") AndAlso Not .IsNull("sample_type_code") AndAlso _formatDefinition.Package.Tables("rt_sample_type").Select(String.Format("sample_type_code='{0}' and (sample_type_class='NF' or sample_type_class='NFQ')", .Item("sample_type_code").ToString().Replace("'", "''"))).Length > 0 Then
                 AddError(e.Row, e.Row.Table.Columns("sample_method"), EddErrors.Err39)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sample_method"), EddErrors.Err39)
@@ -455,7 +455,7 @@ Partial Public Class WELVORAHandler
             Dim sampleType As String = .Item("sample_type_code").ToString.ToUpperInvariant
             ' QC sample types (classes LQ, FQ, NFQ) must not carry a location. MS, MSD, FD and RD
             ' are exempt, and an empty type is not checked.
-            If (Not .IsNull("sys_loc_code") AndAlso sampleType.Length > 0 AndAlso sampleType <> "MS" AndAlso sampleType <> "MSD" AndAlso sampleType <> "FD" AndAlso sampleType <> "RD") AndAlso _formatDefinition.Package.Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and (sample_type_class = 'LQ' or sample_type_class= 'FQ' or sample_type_class = 'NFQ')", sampleType)).Length > 0 Then
+            If (Not .IsNull("sys_loc_code") AndAlso sampleType.Length > 0 AndAlso sampleType <> "MS" AndAlso sampleType <> "MSD" AndAlso sampleType <> "FD" AndAlso sampleType <> "RD") AndAlso _formatDefinition.Package.Tables("rt_sample_type").Select(String.Format("sample_type_code = '{0}' and (sample_type_class = 'LQ' or sample_type_class= 'FQ' or sample_type_class = 'NFQ')", sampleType.Replace("'", "''"))).Length > 0 Then
                 AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err63)
             Else
                 RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err63)

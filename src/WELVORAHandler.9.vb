@@ -211,8 +211,8 @@ Partial Public Class WELVORAHandler
         With e.Row
             ' The order is: a self-reference fails at once; then the submission's Subfacility
             ' table; then the dbSubfacilities cache; then one database query. Without a connection
-            ' the error is always removed.
-            If Not .IsNull("parent_subfacility_code") AndAlso Not _formatDefinition.package.Connection Is Nothing Then
+            ' only the self-reference is an error.
+            If Not .IsNull("parent_subfacility_code") Then
                 Dim parentSubfacCode = .Item("parent_subfacility_code").ToString
                 If parentSubfacCode.ToUpperInvariant = .Item("subfacility_code").ToString.ToUpperInvariant Then
                     AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
@@ -225,7 +225,7 @@ Partial Public Class WELVORAHandler
                 End If
                 ' Only hits are cached, so a code that is not in the database is queried again on
                 ' every change. Contains is case-sensitive, unlike the self-reference test above.
-                If Not dbSubfacilities.Contains(parentSubfacCode) Then
+                If Not dbSubfacilities.Contains(parentSubfacCode) AndAlso Not _formatDefinition.package.Connection Is Nothing Then
                     ' Apostrophes are doubled to keep the code inside the SQL literal, so A'1 is
                     ' sent as 'A''1'. FacilityId goes in unquoted.
                     Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacCode.Replace("'", "''")))
@@ -565,8 +565,8 @@ Partial Public Class WELVORAHandler
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Friend Sub ERR158(ByVal e As DataColumnChangeEventArgs)
-        ' This uses the same layered lookup as ERR155, for subfacility_code. It shares the
-        ' dbSysLocCodes cache, so a code recorded by either check counts as found for both.
+        ' This uses the same layered lookup as ERR155, for subfacility_code. Codes found in the
+        ' database go to the dbSubfacilities cache, not ERR155's dbSysLocCodes.
         With e.Row
             Try
                 If Not .IsNull("subfacility_code") Then
@@ -575,11 +575,11 @@ Partial Public Class WELVORAHandler
                     Dim isInCache = Location.Rows.Contains(locCode)
                     Dim isInDb As Boolean = False
                     If locRow IsNot Nothing Then
-                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(32, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
                     End If
                     If _formatDefinition.package.Connection IsNot Nothing Then
-                        If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''"))).Length = 0 Then
-                            If Not dbSysLocCodes.Contains(locCode) Then
+                        If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''"))).Length = 0 Then
+                            If Not dbSubfacilities.Contains(locCode) Then
                                 Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''")))
                                 If ex Is Nothing Then
                                     ' This may still be reversed below: a match in the
@@ -587,7 +587,7 @@ Partial Public Class WELVORAHandler
                                     ' the final test.
                                     AddError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
                                 Else
-                                    dbSysLocCodes.Add(locCode)
+                                    dbSubfacilities.Add(locCode)
                                     isInDb = True
                                     RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
                                 End If

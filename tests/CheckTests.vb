@@ -108,18 +108,20 @@ Public Class CheckTests
         Assert.True(row.IsNull("latitude"))
     End Sub
 
-    ' Job 5: a PZMTR location needs a well row; adding the well clears the error. A diameter
-    ' without its unit is flagged.
+    ' Job 5: a PZMTR location needs a well row; adding the well clears the error, also after
+    ' an accepted location was deleted. A diameter without its unit is flagged.
     <Fact>
     Public Sub WellAndGeologyChecks()
         Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Well_v5.txt")
-        Dim location As DataRow = efd.Tables("Location_v5").Rows(1)
+        Dim location As DataRow = efd.Tables("Location_v5").Rows(2)
         location("loc_type") = "PZMTR"
         Assert.Contains(CType(187, EddErrors), Codes(location, "loc_type"))
-        efd.Tables("Well_v5").Rows.Add("MW-1")
+        efd.Tables("Location_v5").AcceptChanges()
+        efd.Tables("Location_v5").Rows(1).Delete()
+        efd.Tables("Well_v5").Rows.Add("SB-2")
         Assert.DoesNotContain(CType(187, EddErrors), Codes(location, "loc_type"))
 
-        Dim segment As DataRow = efd.Tables("WellConstruction_v5").Rows.Add("MW-1")
+        Dim segment As DataRow = efd.Tables("WellConstruction_v5").Rows.Add("SB-2")
         segment("inner_diameter") = "2"
         Assert.NotEmpty(Codes(segment, "diameter_unit"))
     End Sub
@@ -153,7 +155,8 @@ Public Class CheckTests
     End Sub
 
     ' Job 8: a vapour intrusion sample with a tracer test needs the seal, an air sample its
-    ' duration; a result analysed before its VI sample was taken conflicts (no Sample_v5 rows).
+    ' duration; a result analysed before its VI sample was taken conflicts (no Sample_v5 rows);
+    ' a chemical name fills the missing CAS number.
     <Fact>
     Public Sub VaporIntrusionChecks()
         Dim efd As EddFormatDefinition = LoadData("VI_Samples_v5.txt")
@@ -165,6 +168,8 @@ Public Class CheckTests
         Dim result As DataRow = efd.Tables("VI_TestResultsQC_v5").Rows.Add("VS-1")
         result("analysis_date") = "2026-01-15"
         Assert.Contains(EddErrors.DateConflict, Codes(result, "analysis_date"))
+        result("chemical_name") = "Benzene"
+        Assert.Equal("71-43-2", result("cas_rn"))
     End Sub
 
     ' The slips mended in the rules: each gives the result its text describes.

@@ -49,7 +49,7 @@ Public Class SignSubmitTests
     End Sub
 
     ' Job 13: Save writes a signed zip the zip loader reads back; with no user name it stops
-    ' and writes nothing; a saved password comes back the next time.
+    ' and writes nothing; a saved password comes back the next time and signs as before.
     <Fact>
     Public Sub SignAndSave()
         Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Sample_v5.txt")
@@ -72,9 +72,21 @@ Public Class SignSubmitTests
 
         form = Open(efd)
         Assert.Equal("alice", Find(Of TextBox)(form, "txtUser").Text)
-        Assert.Equal("secret", Find(Of TextBox)(form, "txtPassword").Text)
-        form.Close()
+        Find(Of UltraCombo)(form, "cbxProgramCode").Value = "SIRS"
+        Find(Of UltraCombo)(form, "cbxFacility").Value = "DE-0001"
+        Dim again As String = Path.Combine(_folder, "again.zip")
+        Answer("key ctrl+a", "type --delay 20 " & again, "key Return", "key Return")
+        Find(Of Button)(form, "btnSave").PerformClick()
+        Assert.Equal(Signature(zip), Signature(again))
     End Sub
+
+    Private Shared Function Signature(ByVal zip As String) As String
+        Using archive As Compression.ZipArchive = Compression.ZipFile.OpenRead(zip)
+            Using reader As New StreamReader(archive.GetEntry("signature").Open)
+                Return reader.ReadToEnd
+            End Using
+        End Using
+    End Function
 
     ' Job 14: a known user's EDD goes in 4096-byte chunks and is stored whole; an unknown user
     ' is refused and nothing is stored.

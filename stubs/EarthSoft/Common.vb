@@ -1,7 +1,7 @@
 ' Stand-in for the EDD processor's common library (EarthSoft.Common): messages, the current
 ' user's remembered values, folders, the password hash, the checksum, help and resources, and the
-' logger. Password "hashing" here is a plain stand-in: a fixed salt and Base64, so that
-' DecryptStringBase64 gives the password back, as the sign dialog needs.
+' logger. The password hash is a plain stand-in: SHA-256 of a fixed salt and the password, in
+' Base64; like a real hash it cannot be turned back into the password.
 Imports System.IO
 Imports System.Text
 Imports System.Windows.Forms
@@ -95,11 +95,9 @@ Namespace EarthSoft.Common
             End Function
 
             Public Shared Function HashPasswordSalt(ByVal password As System.String) As System.String
-                Return Convert.ToBase64String(Encoding.UTF8.GetBytes(Salt & password))
-            End Function
-
-            Friend Shared Function Unsalt(ByVal text As System.String) As System.String
-                Return If(text.StartsWith(Salt), text.Substring(Salt.Length), System.String.Empty)
+                Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create
+                    Return Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(Salt & password)))
+                End Using
             End Function
         End Class
 
@@ -120,16 +118,6 @@ Namespace EarthSoft.Common
                 Return _value
             End Function
         End Class
-    End Class
-
-    Public Class Encryption
-        Public Shared Function DecryptStringBase64(ByVal text As String) As String
-            Try
-                Return Utilities.String.Unsalt(Encoding.UTF8.GetString(Convert.FromBase64String(text)))
-            Catch ex As FormatException
-                Return String.Empty
-            End Try
-        End Function
     End Class
 
     Public Class Help
