@@ -1,4 +1,4 @@
-﻿Imports System.IO
+Imports System.IO
 Imports EarthSoft.Common
 Imports EarthSoft.EDP
 Imports log4net
