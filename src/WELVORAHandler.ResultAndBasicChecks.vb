@@ -199,15 +199,15 @@ Partial Public Class WELVORAHandler
 
                 ' An empty Select result means no test row has this exact key.
                 If Not TestResultQC.Select(criteria).Length > 0 Then
-                    AddError(e.Row, EddErrors.ERR65)
+                    AddError(e.Row, EddErrors.Err65)
                 Else
-                    RemoveError(e.Row, EddErrors.ERR65)
+                    RemoveError(e.Row, EddErrors.Err65)
                 End If
                 batchRow = Nothing
             Else
                 ' Any null key column means the lookup cannot be built, so ERR65 is removed
                 ' instead of being left over from an earlier value.
-                RemoveError(e.Row, EddErrors.ERR65)
+                RemoveError(e.Row, EddErrors.Err65)
             End If
         End If
     End Sub

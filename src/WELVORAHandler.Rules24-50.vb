@@ -17,12 +17,12 @@ Partial Public Class WELVORAHandler
             ' Quotes are doubled for the Select filter. An empty parent_sample_code clears the
             ' error instead of being looked up.
             If BasicChemistry.Select("sys_sample_code='" & e.Row("parent_sample_code").ToString().Replace("'", "''") & "'").Length = 0 Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(65, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err65)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(65, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err65)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(65, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err65)
         End If
     End Sub
 
@@ -30,12 +30,12 @@ Partial Public Class WELVORAHandler
         If e.Row("parent_loc_code").ToString() <> "" Then
             ' Same rule as ERR24, but for parent locations looked up in Location.
             If Location.Select("sys_loc_code='" & e.Row("parent_loc_code").ToString().Replace("'", "''") & "'").Length = 0 Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_loc_code"), CType(65, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_loc_code"), EddErrors.Err65)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_loc_code"), CType(65, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_loc_code"), EddErrors.Err65)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_loc_code"), CType(65, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_loc_code"), EddErrors.Err65)
         End If
     End Sub
 
@@ -46,36 +46,36 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR25(ByVal e As DataColumnChangeEventArgs)
         If e.Row("analysis_location") Is DBNull.Value OrElse Not e.Row("analysis_location").ToString().ToUpper().Equals("FI") Then
             If e.Row.IsNull("lab_name_code") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_name_code"), CType(11, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_name_code"), EddErrors.Err11)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_name_code"), CType(11, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_name_code"), EddErrors.Err11)
             End If
             If e.Row.IsNull("qc_level") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("qc_level"), CType(11, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("qc_level"), EddErrors.Err11)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("qc_level"), CType(11, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("qc_level"), EddErrors.Err11)
             End If
             If e.Row.IsNull("lab_sample_id") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_sample_id"), CType(11, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_sample_id"), EddErrors.Err11)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_sample_id"), CType(11, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_sample_id"), EddErrors.Err11)
             End If
             If e.Row.IsNull("lab_matrix_code") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_matrix_code"), CType(11, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("lab_matrix_code"), EddErrors.Err11)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_matrix_code"), CType(11, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_matrix_code"), EddErrors.Err11)
             End If
             If e.Row.IsNull("dilution_factor") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("dilution_factor"), CType(11, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("dilution_factor"), EddErrors.Err11)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("dilution_factor"), CType(11, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("dilution_factor"), EddErrors.Err11)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_name_code"), CType(11, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("qc_level"), CType(11, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_sample_id"), CType(11, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_matrix_code"), CType(11, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("dilution_factor"), CType(11, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_name_code"), EddErrors.Err11)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("qc_level"), EddErrors.Err11)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_sample_id"), EddErrors.Err11)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("lab_matrix_code"), EddErrors.Err11)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("dilution_factor"), EddErrors.Err11)
         End If
     End Sub
 
@@ -83,9 +83,9 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         ' A result_value alongside detect_flag N (any case) is error 19.
         If Not row.IsNull("result_value") AndAlso row("detect_flag").ToString().ToUpper() = "N" Then
-            MyBase.AddError(e.Row, row.Table.Columns("result_value"), CType(19, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("result_value"), EddErrors.Err19)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), CType(19, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), EddErrors.Err19)
         End If
         row = Nothing
     End Sub
@@ -94,9 +94,9 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         ' Any one of the five datum fields requires datum_start_date.
         If (row("datum_value") IsNot DBNull.Value OrElse row("datum_unit") IsNot DBNull.Value OrElse row("step_or_linear") IsNot DBNull.Value OrElse row("datum_collection_method_code") IsNot DBNull.Value OrElse row("datum_desc") IsNot DBNull.Value) AndAlso row("datum_start_date") Is DBNull.Value Then
-            MyBase.AddError(e.Row, row.Table.Columns("datum_start_date"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("datum_start_date"), EddErrors.Err66)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("datum_start_date"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("datum_start_date"), EddErrors.Err66)
         End If
         row = Nothing
     End Sub
@@ -104,9 +104,9 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR28(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         If row("depth_to_bottom_of_screen") IsNot DBNull.Value AndAlso row("depth_to_top_of_screen") Is DBNull.Value Then
-            MyBase.AddError(e.Row, row.Table.Columns("depth_to_top_of_screen"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("depth_to_top_of_screen"), EddErrors.Err66)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("depth_to_top_of_screen"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("depth_to_top_of_screen"), EddErrors.Err66)
         End If
         row = Nothing
     End Sub
@@ -116,9 +116,9 @@ Partial Public Class WELVORAHandler
         ' interpreted_qualifiers is required only when validated_yn is N and lab_qualifiers is
         ' present.
         If row.IsNull("interpreted_qualifiers") AndAlso row("validated_yn").ToString().ToUpperInvariant() = "N" AndAlso Not row.IsNull("lab_qualifiers") Then
-            MyBase.AddError(e.Row, row.Table.Columns("interpreted_qualifiers"), CType(102, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("interpreted_qualifiers"), EddErrors.Err102)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("interpreted_qualifiers"), CType(102, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("interpreted_qualifiers"), EddErrors.Err102)
         End If
         row = Nothing
     End Sub
@@ -126,9 +126,9 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR31(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         If (row("start_depth") IsNot DBNull.Value OrElse row("end_depth") IsNot DBNull.Value) AndAlso row("depth_unit") Is DBNull.Value Then
-            MyBase.AddError(e.Row, row.Table.Columns("depth_unit"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("depth_unit"), EddErrors.Err66)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("depth_unit"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("depth_unit"), EddErrors.Err66)
         End If
         row = Nothing
     End Sub
@@ -137,9 +137,9 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         ' Uses ToString, so an empty string counts as missing, unlike the IsNull checks elsewhere.
         If row("counting_error").ToString() <> String.Empty AndAlso row("uncertainty").ToString() = String.Empty Then
-            MyBase.AddError(e.Row, row.Table.Columns("uncertainty"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("uncertainty"), EddErrors.Err66)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("uncertainty"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("uncertainty"), EddErrors.Err66)
         End If
         row = Nothing
     End Sub
@@ -150,9 +150,9 @@ Partial Public Class WELVORAHandler
         ' Only detect_flag Y or N triggers the flag. Any other detect flag clears it even when
         ' validated_yn is N.
         If Not row.IsNull("validator_qualifiers") AndAlso row("validated_yn").ToString().ToUpperInvariant() = "N" AndAlso (detectFlag = "Y" OrElse detectFlag = "N") Then
-            MyBase.AddError(e.Row, row.Table.Columns("validator_qualifiers"), CType(44, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("validator_qualifiers"), EddErrors.Err44)
         Else
-            MyBase.RemoveError(e.Row, row.Table.Columns("validator_qualifiers"), CType(44, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("validator_qualifiers"), EddErrors.Err44)
         End If
         row = Nothing
     End Sub
@@ -162,9 +162,9 @@ Partial Public Class WELVORAHandler
         ' depth_unit is required as soon as any depth or elevation measure is present,
         ' water_level_elev included.
         If row.IsNull("depth_unit") AndAlso (Not (row.IsNull("corrected_elev") AndAlso row.IsNull("measured_depth_of_well") AndAlso row.IsNull("corrected_depth") AndAlso row.IsNull("dnapl_depth") AndAlso row.IsNull("lnapl_depth") AndAlso row.IsNull("water_level_depth")) OrElse Not row.IsNull("water_level_elev")) Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns("depth_unit"), CType(22, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err22)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), CType(22, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err22)
         End If
         row = Nothing
     End Sub
@@ -175,18 +175,18 @@ Partial Public Class WELVORAHandler
         ' Each missing depth is flagged on its own column, so a row can carry one or both errors.
         If matrixCode = "SO" OrElse matrixCode = "WG" Then
             If row.IsNull("start_depth") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("start_depth"), CType(23, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("start_depth"), EddErrors.Err23)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("start_depth"), CType(23, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("start_depth"), EddErrors.Err23)
             End If
             If row.IsNull("end_depth") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("end_depth"), CType(23, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("end_depth"), EddErrors.Err23)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("end_depth"), CType(23, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("end_depth"), EddErrors.Err23)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("start_depth"), CType(23, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("end_depth"), CType(23, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("start_depth"), EddErrors.Err23)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("end_depth"), EddErrors.Err23)
         End If
         row = Nothing
     End Sub
@@ -195,18 +195,18 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         If Not row.IsNull("depth_of_well") Then
             If row.IsNull("depth_unit") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("depth_unit"), CType(24, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err24)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), CType(24, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err24)
             End If
             If row.IsNull("depth_measure_method") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("depth_measure_method"), CType(24, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("depth_measure_method"), EddErrors.Err24)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_measure_method"), CType(24, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_measure_method"), EddErrors.Err24)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), CType(24, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_measure_method"), CType(24, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err24)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_measure_method"), EddErrors.Err24)
         End If
         row = Nothing
     End Sub
@@ -220,16 +220,16 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         Dim resultValue As String = row("result_value").ToString()
         If Not String.IsNullOrEmpty(resultValue) AndAlso resultValue.ToLower().Equals("other") Then
-            MyBase.RemoveError(e.Row, row.Table.Columns("cas_rn"), CType(66, EddErrors))
-            MyBase.RemoveError(e.Row, row.Table.Columns("result_unit"), CType(66, EddErrors))
-            MyBase.AddError(e.Row, row.Table.Columns("screen_result"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, row.Table.Columns("cas_rn"), EddErrors.Err66)
+            MyBase.RemoveError(e.Row, row.Table.Columns("result_unit"), EddErrors.Err66)
+            MyBase.AddError(e.Row, row.Table.Columns("screen_result"), EddErrors.Err66)
             MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), CType(74, EddErrors))
         Else
             ' These adds must come before the clearing lines below, which remove error 66 from any
             ' required column that is already filled.
-            MyBase.AddError(e.Row, row.Table.Columns("result_unit"), CType(66, EddErrors))
-            MyBase.RemoveError(e.Row, row.Table.Columns("screen_result"), CType(66, EddErrors))
-            MyBase.AddError(e.Row, row.Table.Columns("cas_rn"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, row.Table.Columns("result_unit"), EddErrors.Err66)
+            MyBase.RemoveError(e.Row, row.Table.Columns("screen_result"), EddErrors.Err66)
+            MyBase.AddError(e.Row, row.Table.Columns("cas_rn"), EddErrors.Err66)
         End If
         ' A non-empty value that is neither a number nor "other" gets error 74. Double.TryParse
         ' uses the current culture, so "1,5" is accepted or rejected depending on the machine's
@@ -240,9 +240,9 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), CType(74, EddErrors))
         End If
         ' An empty string counts as missing here, the same as DBNull.
-        If row("result_unit").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("result_unit"), CType(66, EddErrors))
-        If row("screen_result").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("screen_result"), CType(66, EddErrors))
-        If row("cas_rn").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("cas_rn"), CType(66, EddErrors))
+        If row("result_unit").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("result_unit"), EddErrors.Err66)
+        If row("screen_result").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("screen_result"), EddErrors.Err66)
+        If row("cas_rn").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("cas_rn"), EddErrors.Err66)
         row = Nothing
     End Sub
 
@@ -272,12 +272,12 @@ Partial Public Class WELVORAHandler
                     ' CompareTo must return 0, so the values must be equal to the tick. A stored
                     ' value with a time of day never matches a date-only entry for the same day.
                     If cachedRow("sample_date") IsNot DBNull.Value AndAlso sampleDate.CompareTo(CDate(cachedRow("sample_date").ToString())) = 0 Then
-                        MyBase.AddError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
+                        MyBase.AddError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
                         ' Error 25 is cleared whenever 26 is set, so this path never leaves both
                         ' on the date column.
-                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(25, EddErrors))
+                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err25)
                     Else
-                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
+                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
                     End If
                     ' A cache hit decides the row without querying the database.
                     Return
@@ -291,18 +291,18 @@ Partial Public Class WELVORAHandler
                     Dim dbDate As Object = ds.Tables("dt_sample").Rows(0)("sample_date")
                     dbSamples.Rows.Add(New Object() {sampleCode, dbDate})
                     If dbDate IsNot DBNull.Value AndAlso sampleDate.CompareTo(CDate(dbDate)) = 0 Then
-                        MyBase.AddError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
-                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(25, EddErrors))
+                        MyBase.AddError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
+                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err25)
                     Else
-                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
+                        MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
                     End If
                 Else
-                    MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(25, EddErrors))
-                    MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
+                    MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err25)
+                    MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
                 End If
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(25, EddErrors))
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), CType(26, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err25)
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns(dateColumn), EddErrors.Err26)
             End If
         Catch ex As Exception
         End Try
@@ -328,11 +328,11 @@ Partial Public Class WELVORAHandler
             yColumn = "northing"
         End If
         If Not row.IsNull(xColumn) AndAlso Not row.IsNull(yColumn) AndAlso Double.TryParse(row(xColumn).ToString(), xValue) AndAlso Double.TryParse(row(yColumn).ToString(), yValue) AndAlso xValue = 0.0 AndAlso yValue = 0.0 Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns(xColumn), CType(28, EddErrors))
-            MyBase.AddError(e.Row, e.Row.Table.Columns(yColumn), CType(28, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns(xColumn), EddErrors.Err28)
+            MyBase.AddError(e.Row, e.Row.Table.Columns(yColumn), EddErrors.Err28)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns(xColumn), CType(28, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns(yColumn), CType(28, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns(xColumn), EddErrors.Err28)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns(yColumn), EddErrors.Err28)
         End If
         row = Nothing
     End Sub
@@ -340,9 +340,9 @@ Partial Public Class WELVORAHandler
     Private Sub ERR39(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         If row.IsNull("foundation_thickness_unit") AndAlso (Not row.IsNull("foundation_wall_thickness") OrElse Not row.IsNull("foundation_floor_thickness")) Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), CType(66, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EddErrors.Err66)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), CType(66, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EddErrors.Err66)
         End If
         row = Nothing
     End Sub
@@ -354,14 +354,14 @@ Partial Public Class WELVORAHandler
     Private Sub ERR40(ByVal e As DataColumnChangeEventArgs, ByVal lengthCol As String, ByVal unitCol As String)
         Dim row As DataRow = e.Row
         If Not row.IsNull(lengthCol) AndAlso row.IsNull(unitCol) Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns(unitCol), CType(101, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns(unitCol), EddErrors.Err101)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns(unitCol), CType(101, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns(unitCol), EddErrors.Err101)
         End If
         If row.IsNull(lengthCol) AndAlso Not row.IsNull(unitCol) Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns(lengthCol), CType(101, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns(lengthCol), EddErrors.Err101)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns(lengthCol), CType(101, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns(lengthCol), EddErrors.Err101)
         End If
         row = Nothing
     End Sub
@@ -377,12 +377,12 @@ Partial Public Class WELVORAHandler
             ' segment_type is not counted.
             Dim matches As DataRow() = WellConstruction.Select(String.Format("sys_loc_code='{0}' and start_depth='{1}' and end_depth='{2}' and segment_type<>'{3}' and line<>{4}", New Object() {row("sys_loc_code").ToString().Replace("'", "''"), row("start_depth").ToString().Replace("'", "''"), row("end_depth").ToString().Replace("'", "''"), row("segment_type").ToString().Replace("'", "''"), row("line")}))
             If matches.Length > 0 Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(29, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err29)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(29, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err29)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(29, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err29)
         End If
         row = Nothing
     End Sub
@@ -392,9 +392,9 @@ Partial Public Class WELVORAHandler
         ' The status must equal "abandoned/sealed" exactly, ignoring case. Nearby spellings are
         ' not flagged.
         If row.IsNull("abandonment_date") AndAlso row("well_status").ToString().ToLowerInvariant() = "abandoned/sealed" Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns("abandonment_date"), CType(30, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns("abandonment_date"), EddErrors.Err30)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("abandonment_date"), CType(30, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("abandonment_date"), EddErrors.Err30)
         End If
         row = Nothing
     End Sub
@@ -403,18 +403,18 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow = e.Row
         If row("well_status").ToString().ToLowerInvariant() = "active" Then
             If row.IsNull("top_casing_elev") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("top_casing_elev"), CType(31, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("top_casing_elev"), EddErrors.Err31)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), CType(31, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), EddErrors.Err31)
             End If
             If row.IsNull("datum_collection_method_code") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), CType(31, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), EddErrors.Err31)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), CType(31, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), EddErrors.Err31)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), CType(31, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), CType(31, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), EddErrors.Err31)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), EddErrors.Err31)
         End If
         row = Nothing
     End Sub
@@ -424,11 +424,11 @@ Partial Public Class WELVORAHandler
         ' Without dry_indicator_yn Y, one of the two water level values is required. Both columns
         ' are flagged and cleared together.
         If row.IsNull("water_level_depth") AndAlso row.IsNull("water_level_elev") AndAlso Not e.Row("dry_indicator_yn").ToString().ToUpper().Equals("Y") Then
-            MyBase.AddError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(33, EddErrors))
-            MyBase.AddError(e.Row, e.Row.Table.Columns("water_level_elev"), CType(33, EddErrors))
+            MyBase.AddError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err33)
+            MyBase.AddError(e.Row, e.Row.Table.Columns("water_level_elev"), EddErrors.Err33)
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(33, EddErrors))
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_elev"), CType(33, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err33)
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_elev"), EddErrors.Err33)
         End If
         row = Nothing
     End Sub
@@ -443,14 +443,14 @@ Partial Public Class WELVORAHandler
             ' Rows.Find requires a primary key on rt_sample_type.
             Dim sampleType As DataRow = _formatDefinition.package.Tables("rt_sample_type").Rows.Find(row("sample_type_code").ToString())
             If sampleType IsNot Nothing AndAlso row.IsNull("parent_sample_code") AndAlso sampleType("needs_parent_sample").ToString().ToUpperInvariant() = "Y" Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(34, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err34)
             ElseIf sampleType IsNot Nothing AndAlso Not row.IsNull("parent_sample_code") AndAlso sampleType("needs_parent_sample").ToString().ToUpperInvariant() = "N" Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(34, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err34)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(34, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err34)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), CType(34, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err34)
         End If
         row = Nothing
     End Sub
@@ -464,12 +464,12 @@ Partial Public Class WELVORAHandler
         If Not row.IsNull("sample_matrix_code") AndAlso row("sample_type_code").ToString().ToUpperInvariant() = "N" Then
             Dim matrix As DataRow = _formatDefinition.package.Tables("rt_matrix").Rows.Find(row("sample_matrix_code").ToString())
             If matrix IsNot Nothing AndAlso (matrix.IsNull("matrix_class") OrElse matrix("matrix_class").ToString().ToUpperInvariant() = "LAB") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), CType(35, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err35)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), CType(35, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err35)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), CType(35, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err35)
         End If
         row = Nothing
     End Sub
@@ -484,12 +484,12 @@ Partial Public Class WELVORAHandler
             Dim matrixCode As Object = row("sample_matrix_code").ToString().ToUpperInvariant()
             Dim typeCode As Object = row("sample_type_code").ToString().ToUpperInvariant()
             If (matrixCode = "WG" OrElse matrixCode = "SO") AndAlso (typeCode = "TB" OrElse typeCode = "EB" OrElse typeCode = "FB") Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(36, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err36)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(36, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err36)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(36, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err36)
         End If
         row = Nothing
     End Sub
@@ -522,9 +522,9 @@ Partial Public Class WELVORAHandler
             ' later steps from using the missing connection.
             If Not found AndAlso _formatDefinition.package.Connection Is Nothing Then
                 If parentTable.Rows.Count > 0 Then
-                    MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(105, EddErrors))
+                    MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
                 Else
-                    MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(105, EddErrors))
+                    MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
                 End If
                 Return
             End If
@@ -545,12 +545,12 @@ Partial Public Class WELVORAHandler
                 End If
             End If
             If Not found Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(105, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(105, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(105, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
         End If
         row = Nothing
     End Sub
@@ -565,12 +565,12 @@ Partial Public Class WELVORAHandler
         If row("sample_source").ToString().ToUpperInvariant() = "FIELD" AndAlso Not row.IsNull("sample_type_code") Then
             Dim sampleType As DataRow = _formatDefinition.package.Tables("rt_sample_type").Rows.Find(row("sample_type_code").ToString())
             If sampleType IsNot Nothing AndAlso Not err50SampleTypeClass.Contains(sampleType("sample_type_class").ToString().ToUpperInvariant()) Then
-                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(37, EddErrors))
+                MyBase.AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err37)
             Else
-                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(37, EddErrors))
+                MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err37)
             End If
         Else
-            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(37, EddErrors))
+            MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err37)
         End If
         row = Nothing
     End Sub

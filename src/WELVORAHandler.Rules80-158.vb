@@ -11,9 +11,9 @@ Partial Public Class WELVORAHandler
             ' The matrix code is upper-cased before the lookup, so err80MatrixCodes only matches
             ' entries stored in upper case.
             If .IsNull("sample_duration") AndAlso err80MatrixCodes.Contains(.Item("sample_matrix_code").ToString.ToUpperInvariant) Then
-                AddError(e.Row, e.Row.Table.Columns("sample_duration"), CType(110, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sample_duration"), EddErrors.Err110)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sample_duration"), CType(110, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sample_duration"), EddErrors.Err110)
             End If
         End With
     End Sub
@@ -23,9 +23,9 @@ Partial Public Class WELVORAHandler
             ' Contains matches substrings, so any loc_type with WELL or PZMTR anywhere in it
             ' requires reference_point, not only those exact codes.
             If .IsNull("reference_point") AndAlso (.Item("loc_type").ToString.ToUpperInvariant.Contains("WELL") OrElse .Item("loc_type").ToString.ToUpperInvariant.Contains("PZMTR")) Then
-                AddError(e.Row, .Table.Columns("reference_point"), CType(103, EddErrors))
+                AddError(e.Row, .Table.Columns("reference_point"), EddErrors.Err103)
             Else
-                RemoveError(e.Row, .Table.Columns("reference_point"), CType(103, EddErrors))
+                RemoveError(e.Row, .Table.Columns("reference_point"), EddErrors.Err103)
             End If
         End With
     End Sub
@@ -33,9 +33,9 @@ Partial Public Class WELVORAHandler
     Private Sub ERR82(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("seal_adequate_yn") AndAlso .Item("tracer_test_conducted_yn").ToString.ToUpperInvariant = "Y" Then
-                AddError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), CType(112, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), EddErrors.Err112)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), CType(112, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("seal_adequate_yn"), EddErrors.Err112)
             End If
         End With
     End Sub
@@ -50,11 +50,11 @@ Partial Public Class WELVORAHandler
                 .Item("result_unit").ToString.ToUpperInvariant <> .Item("detection_limit_unit").ToString.ToUpperInvariant AndAlso _
                 _formatDefinition.package.Tables("rt_unit_conversion_factor").Select(String.Format("reported_unit = '{0}' and target_unit = '{1}'", .Item("result_unit").ToString.Replace("'", "''"), .Item("detection_limit_unit").ToString.Replace("'", "''"))).Length = 0 AndAlso _
                 _formatDefinition.package.Tables("rt_unit_conversion_factor").Select(String.Format("reported_unit = '{0}' and target_unit = '{1}'", .Item("detection_limit_unit").ToString.Replace("'", "''"), .Item("result_unit").ToString.Replace("'", "''"))).Length = 0 Then
-                AddError(e.Row, e.Row.Table.Columns("result_unit"), CType(113, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("detection_limit_unit"), CType(113, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("result_unit"), EddErrors.Err113)
+                AddError(e.Row, e.Row.Table.Columns("detection_limit_unit"), EddErrors.Err113)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("result_unit"), CType(113, EddErrors))
-                RemoveError(e.Row, e.Row.Table.Columns("detection_limit_unit"), CType(113, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("result_unit"), EddErrors.Err113)
+                RemoveError(e.Row, e.Row.Table.Columns("detection_limit_unit"), EddErrors.Err113)
             End If
         End With
     End Sub
@@ -63,9 +63,9 @@ Partial Public Class WELVORAHandler
         With e.Row
             ' The unit is required as soon as either gauge reading is present.
             If .IsNull("vac_gauge_unit") AndAlso (Not .IsNull("vac_gauge_initial") OrElse Not .IsNull("vac_gauge_final")) Then
-                AddError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), CType(114, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), EddErrors.Err114)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), CType(114, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("vac_gauge_unit"), EddErrors.Err114)
             End If
         End With
     End Sub
@@ -84,11 +84,11 @@ Partial Public Class WELVORAHandler
             If Not .IsNull("latitude") AndAlso Not .IsNull("longitude") AndAlso _
                     Double.TryParse(.Item("latitude").ToString, latitude) AndAlso latitude = 0 AndAlso _
                     Double.TryParse(.Item("longitude").ToString, longitude) AndAlso longitude = 0 Then
-                AddError(e.Row, e.Row.Table.Columns("latitude"), CType(61, EddErrors))
-                AddError(e.Row, e.Row.Table.Columns("longitude"), CType(61, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("latitude"), EddErrors.Err61)
+                AddError(e.Row, e.Row.Table.Columns("longitude"), EddErrors.Err61)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("latitude"), CType(61, EddErrors))
-                RemoveError(e.Row, e.Row.Table.Columns("longitude"), CType(61, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("latitude"), EddErrors.Err61)
+                RemoveError(e.Row, e.Row.Table.Columns("longitude"), EddErrors.Err61)
             End If
         End With
     End Sub
@@ -99,9 +99,9 @@ Partial Public Class WELVORAHandler
             ' upper-case entries.
             If Not .IsNull("data_provider") AndAlso _
                 err86DataProviders.Contains(.Item("data_provider").ToString.ToUpperInvariant) Then
-                AddError(e.Row, e.Row.Table.Columns("data_provider"), CType(62, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("data_provider"), EddErrors.Err62)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("data_provider"), CType(62, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("data_provider"), EddErrors.Err62)
             End If
         End With
     End Sub
@@ -111,11 +111,11 @@ Partial Public Class WELVORAHandler
             ' The error is raised only when depth_unit is given with neither depth. One depth
             ' alone clears it on both columns.
             If .IsNull("start_depth") AndAlso .IsNull("end_depth") AndAlso Not .IsNull("depth_unit") Then
-                AddError(e.Row, .Table.Columns("start_depth"), CType(66, EddErrors))
-                AddError(e.Row, .Table.Columns("end_depth"), CType(66, EddErrors))
+                AddError(e.Row, .Table.Columns("start_depth"), EddErrors.Err66)
+                AddError(e.Row, .Table.Columns("end_depth"), EddErrors.Err66)
             Else
-                RemoveError(e.Row, .Table.Columns("start_depth"), CType(66, EddErrors))
-                RemoveError(e.Row, .Table.Columns("end_depth"), CType(66, EddErrors))
+                RemoveError(e.Row, .Table.Columns("start_depth"), EddErrors.Err66)
+                RemoveError(e.Row, .Table.Columns("end_depth"), EddErrors.Err66)
             End If
         End With
     End Sub
@@ -126,9 +126,9 @@ Partial Public Class WELVORAHandler
             ' ignoring case.
             If .IsNull("observation_date") AndAlso _
                 .Item("coord_sys_desc").ToString.ToUpperInvariant = "SP NAD 27 DE 0700" Then
-                AddError(e.Row, .Table.Columns("observation_date"), CType(104, EddErrors))
+                AddError(e.Row, .Table.Columns("observation_date"), EddErrors.Err104)
             Else
-                RemoveError(e.Row, .Table.Columns("observation_date"), CType(104, EddErrors))
+                RemoveError(e.Row, .Table.Columns("observation_date"), EddErrors.Err104)
             End If
         End With
     End Sub
@@ -138,9 +138,9 @@ Partial Public Class WELVORAHandler
             ' ERR89 and ERR92 together make dry_indicator_yn required unless measurement_method is
             ' NM, and forbidden when it is NM.
             If .IsNull("dry_indicator_yn") AndAlso .Item("measurement_method").ToString.ToUpperInvariant <> "NM" Then
-                AddError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), CType(120, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), EddErrors.Err120)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), CType(120, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), EddErrors.Err120)
             End If
         End With
     End Sub
@@ -150,9 +150,9 @@ Partial Public Class WELVORAHandler
             ' ERR90 and ERR91 pair up: dry_indicator_yn N requires a water_level_depth, and Y
             ' forbids one. A null indicator reads as an empty string, so neither rule applies.
             If .IsNull("water_level_depth") AndAlso .Item("dry_indicator_yn").ToString.ToUpperInvariant = "N" Then
-                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(119, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err119)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(119, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err119)
             End If
         End With
     End Sub
@@ -160,9 +160,9 @@ Partial Public Class WELVORAHandler
     Private Sub ERR91(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             If Not .IsNull("water_level_depth") AndAlso .Item("dry_indicator_yn").ToString.ToUpperInvariant() = "Y" Then
-                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(122, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err122)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(122, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err122)
             End If
         End With
     End Sub
@@ -170,9 +170,9 @@ Partial Public Class WELVORAHandler
     Private Sub ERR92(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             If Not .IsNull("dry_indicator_yn") AndAlso .Item("measurement_method").ToString.ToUpperInvariant = "NM" Then
-                AddError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), CType(123, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), EddErrors.Err123)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), CType(123, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("dry_indicator_yn"), EddErrors.Err123)
             End If
         End With
     End Sub
@@ -182,9 +182,9 @@ Partial Public Class WELVORAHandler
             ' With method NM no depth may be given. ERR94 requires a remark instead.
             If Not .IsNull("water_level_depth") AndAlso _
                 .Item("measurement_method").ToString.ToUpperInvariant = "NM" Then
-                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(124, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err124)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), CType(124, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err124)
             End If
         End With
     End Sub
@@ -192,9 +192,9 @@ Partial Public Class WELVORAHandler
     Private Sub ERR94(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             If .IsNull("remark") AndAlso .Item("measurement_method").ToString.ToUpperInvariant = "NM" Then
-                AddError(e.Row, e.Row.Table.Columns("remark"), CType(125, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("remark"), EddErrors.Err125)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("remark"), CType(125, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("remark"), EddErrors.Err125)
             End If
         End With
     End Sub
@@ -215,12 +215,12 @@ Partial Public Class WELVORAHandler
             If Not .IsNull("parent_subfacility_code") Then
                 Dim parentSubfacCode = .Item("parent_subfacility_code").ToString
                 If parentSubfacCode.ToUpperInvariant = .Item("subfacility_code").ToString.ToUpperInvariant Then
-                    AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                    AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Return
                 End If
                 Dim drLocn = Subfacility.Rows.Find(parentSubfacCode)
                 If drLocn IsNot Nothing Then
-                    RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                    RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Return
                 End If
                 ' Only hits are cached, so a code that is not in the database is queried again on
@@ -230,16 +230,16 @@ Partial Public Class WELVORAHandler
                     ' sent as 'A''1'. FacilityId goes in unquoted.
                     Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacCode.Replace("'", "''")))
                     If ex Is Nothing Then
-                        AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                        AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Else
                         dbSubfacilities.Add(parentSubfacCode)
-                        RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     End If
                 Else
-                    RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                    RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                 End If
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), CType(127, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
             End If
         End With
     End Sub
@@ -260,9 +260,9 @@ Partial Public Class WELVORAHandler
                 Date.TryParse(.Item("end_measure_date").ToString, endMeasurementDate) AndAlso
                 Date.TryParse(.Item("start_measure_date").ToString, startMeasurementDate) AndAlso
                 endMeasurementDate.CompareTo(startMeasurementDate) < 0 Then
-                AddError(e.Row, e.Row.Table.Columns("end_measure_date"), CType(129, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("end_measure_date"), EddErrors.Err129)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("end_measure_date"), CType(129, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("end_measure_date"), EddErrors.Err129)
             End If
         End With
     End Sub
@@ -276,9 +276,9 @@ Partial Public Class WELVORAHandler
             ' DataTable's CaseSensitive setting.
             If Not .IsNull("task_code") AndAlso _
                 Task.Select(String.Format("task_code='{0}'", .Item("task_code").ToString.Replace("'", "''"))).Length = 0 Then
-                AddError(e.Row, e.Row.Table.Columns("task_code"), CType(126, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("task_code"), EddErrors.Err126)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("task_code"), CType(126, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("task_code"), EddErrors.Err126)
             End If
         End With
     End Sub
@@ -304,9 +304,9 @@ Partial Public Class WELVORAHandler
                 Not (.Item("end_depth") Is DBNull.Value) AndAlso _
                 vEndDepth < vStartDepth Then
 
-                AddError(e.Row, .Table.Columns("end_depth"), CType(128, EddErrors))
+                AddError(e.Row, .Table.Columns("end_depth"), EddErrors.Err128)
             Else
-                RemoveError(e.Row, .Table.Columns("end_depth"), CType(128, EddErrors))
+                RemoveError(e.Row, .Table.Columns("end_depth"), EddErrors.Err128)
             End If
         End With
     End Sub
@@ -330,9 +330,9 @@ Partial Public Class WELVORAHandler
                 Not (.Item("depth_to_bottom_of_screen") Is DBNull.Value) AndAlso _
                 depthBottom < depthTop Then
 
-                AddError(e.Row, .Table.Columns("depth_to_bottom_of_screen"), CType(130, EddErrors))
+                AddError(e.Row, .Table.Columns("depth_to_bottom_of_screen"), EddErrors.Err130)
             Else
-                RemoveError(e.Row, .Table.Columns("depth_to_bottom_of_screen"), CType(130, EddErrors))
+                RemoveError(e.Row, .Table.Columns("depth_to_bottom_of_screen"), EddErrors.Err130)
             End If
         End With
     End Sub
@@ -342,9 +342,9 @@ Partial Public Class WELVORAHandler
             ' The same coordinate system value that ERR88 ties to observation_date is itself
             ' flagged here.
             If .Item("coord_sys_desc").ToString.ToUpperInvariant() = "SP NAD 27 DE 0700" Then
-                AddError(e.Row, e.Row.Table.Columns("coord_sys_desc"), CType(186, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("coord_sys_desc"), EddErrors.Err186)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("coord_sys_desc"), CType(186, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("coord_sys_desc"), EddErrors.Err186)
             End If
         End With
     End Sub
@@ -364,9 +364,9 @@ Partial Public Class WELVORAHandler
                         (.Item("loc_type").ToString.ToUpperInvariant().Contains("PZMTR") OrElse .Item("loc_type").ToString.ToUpperInvariant().Contains("WELL")) AndAlso
                         Not Well.Rows.Contains(locCode) AndAlso
                         Not BasicWell.Rows.Contains(locCode) Then
-                        AddError(e.Row, e.Row.Table.Columns("loc_type"), CType(187, EddErrors))
+                        AddError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err187)
                     Else
-                        RemoveError(e.Row, e.Row.Table.Columns("loc_type"), CType(187, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err187)
                     End If
                 Else
                     ' update active record which referes to updating record
@@ -400,9 +400,9 @@ Partial Public Class WELVORAHandler
                         (.Item("loc_type").ToString.ToUpperInvariant().Contains("PZMTR") OrElse .Item("loc_type").ToString.ToUpperInvariant().Contains("WELL")) AndAlso
                         Not Well.Rows.Contains(locCode) AndAlso
                         Not BasicWell.Rows.Contains(locCode) Then
-                        AddError(e.Row, e.Row.Table.Columns("loc_type"), CType(187, EddErrors))
+                        AddError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err187)
                     Else
-                        RemoveError(e.Row, e.Row.Table.Columns("loc_type"), CType(187, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err187)
                     End If
                 Else
                     ' update active record which referes to updating record
@@ -432,9 +432,9 @@ Partial Public Class WELVORAHandler
             ' This is an exact, case-sensitive match against the whole value, unlike the
             ' upper-cased tests elsewhere. The list is rebuilt on every call.
             If Not .IsNull("loc_type") AndAlso locTypes.Contains(.Item("loc_type").ToString) Then
-                AddError(e.Row, e.Row.Table.Columns("loc_type"), CType(188, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err188)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("loc_type"), CType(188, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err188)
             End If
         End With
     End Sub
@@ -448,9 +448,9 @@ Partial Public Class WELVORAHandler
         With e.Row
             If Not .IsNull("loc_type") AndAlso
                 .Item("loc_type").ToString.ToUpperInvariant = "GENLOC" Then
-                AddError(e.Row, .Table.Columns("loc_type"), CType(189, EddErrors))
+                AddError(e.Row, .Table.Columns("loc_type"), EddErrors.Err189)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("loc_type"), CType(189, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("loc_type"), EddErrors.Err189)
             End If
         End With
     End Sub
@@ -464,9 +464,9 @@ Partial Public Class WELVORAHandler
         With e.Row
             ' This applies to every row, with no condition on other columns.
             If .IsNull("surf_elev") Then
-                AddError(e.Row, e.Row.Table.Columns("surf_elev"), CType(190, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("surf_elev"), EddErrors.Err190)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("surf_elev"), CType(190, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("surf_elev"), EddErrors.Err190)
             End If
         End With
     End Sub
@@ -488,7 +488,7 @@ Partial Public Class WELVORAHandler
                     ' This early removal is not final: the isInCache/isInDb test at the end
                     ' decides whether error 191 stays.
                     If locRow IsNot Nothing Then
-                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                     End If
                     If _formatDefinition.package.Connection IsNot Nothing Then
                         ' The lookup is layered: the package's in-memory dt_location rows for this
@@ -502,26 +502,26 @@ Partial Public Class WELVORAHandler
                                 If ex IsNot Nothing Then
                                     dbSysLocCodes.Add(locCode)
                                     isInDb = True
-                                    RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                                    RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                                 End If
                             Else
                                 isInDb = True
-                                RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                                RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                             End If
                         Else
                             isInDb = True
-                            RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                            RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                         End If
                     End If
                     ' The error is kept only when the code is in neither the submission's Location
                     ' table nor the database. Without a connection, only the submission counts.
                     If Not isInCache And Not isInDb Then
-                        AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                        AddError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                     Else
-                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                     End If
                 Else
-                    RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), CType(191, EddErrors))
+                    RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
                 End If
             Catch ex As Exception
             End Try
@@ -537,9 +537,9 @@ Partial Public Class WELVORAHandler
         With e.Row
             ' DUP is found anywhere in sys_sample_code, in any case.
             If (Not .IsNull("sys_sample_code")) AndAlso (Not .IsNull("sample_type_code")) AndAlso (.Item("sys_sample_code").ToString.ToUpperInvariant.Contains("DUP")) AndAlso (Not .Item("sample_type_code") = "FD") Then
-                AddError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(192, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err192)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), CType(192, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err192)
             End If
         End With
     End Sub
@@ -552,9 +552,9 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR157(ByVal e As DataColumnChangeEventArgs)
         With e.Row
             If (Not .IsNull("sample_matrix_code")) AndAlso .Item("sample_matrix_code") = "W" AndAlso (Not .IsNull("sample_type_code")) AndAlso .Item("sample_type_code") = "N" Then
-                AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), CType(193, EddErrors))
+                AddError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err193)
             Else
-                RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), CType(193, EddErrors))
+                RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err193)
             End If
         End With
     End Sub
@@ -575,7 +575,7 @@ Partial Public Class WELVORAHandler
                     Dim isInCache = Location.Rows.Contains(locCode)
                     Dim isInDb As Boolean = False
                     If locRow IsNot Nothing Then
-                        RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                     End If
                     If _formatDefinition.package.Connection IsNot Nothing Then
                         If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''"))).Length = 0 Then
@@ -585,28 +585,28 @@ Partial Public Class WELVORAHandler
                                     ' This may still be reversed below: a match in the
                                     ' submission's Location table (isInCache) removes error 32 at
                                     ' the final test.
-                                    AddError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                                    AddError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                                 Else
                                     dbSubfacilities.Add(locCode)
                                     isInDb = True
-                                    RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                                    RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                                 End If
                             Else
                                 isInDb = True
-                                RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                                RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                             End If
                         Else
                             isInDb = True
-                            RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                            RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                         End If
                     End If
                     If Not isInCache And Not isInDb Then
-                        AddError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                        AddError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                     Else
-                        RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                        RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                     End If
                 Else
-                    RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), CType(32, EddErrors))
+                    RemoveError(e.Row, e.Row.Table.Columns("subfacility_code"), EddErrors.Err32)
                 End If
             Catch ex As Exception
             End Try

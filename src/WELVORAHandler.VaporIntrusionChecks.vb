@@ -328,15 +328,15 @@ Partial Public Class WELVORAHandler
             Next
             ' Any single match on all six keys is enough to clear the error.
             If VI_TestResultsQC.Select(criteria).Length > 0 Then
-                RemoveError(e.Row, CType(65, EddErrors))
+                RemoveError(e.Row, EddErrors.Err65)
             Else
-                AddError(e.Row, CType(65, EddErrors))
+                AddError(e.Row, EddErrors.Err65)
             End If
         Else
             '
             ' no error if any of the key fields are missing
             '
-            RemoveError(e.Row, CType(65, EddErrors))
+            RemoveError(e.Row, EddErrors.Err65)
         End If
     End Sub
 #End Region
@@ -355,7 +355,7 @@ Partial Public Class WELVORAHandler
         ' 061820: leave the check in, but always remove
         ' the error...
         '
-        RemoveError(e.Row, e.Column, 69)
+        RemoveError(e.Row, e.Column, EddErrors.Err69)
     End Sub
 
 
@@ -466,7 +466,7 @@ Partial Public Class WELVORAHandler
                     RowError.Parse(e.Row.RowError)
                     ' The row's error string is parsed into the shared RowError, changed and
                     ' written back, so other codes already on the row stay.
-                    RowError.Add(CType(1, EddErrors))
+                    RowError.Add(EddErrors.Err1)
                     e.Row.RowError = RowError.ToString
                     Exit Sub
                 End If
@@ -478,7 +478,7 @@ Partial Public Class WELVORAHandler
         RowError.Parse(e.Row.RowError)
         ' Reached when idx is 0, when Errors is below 0, or when every earlier row is a comment
         ' row.
-        RowError.Remove(CType(1, EddErrors))
+        RowError.Remove(EddErrors.Err1)
         e.Row.RowError = RowError.ToString
 
     End Sub
@@ -511,16 +511,16 @@ Partial Public Class WELVORAHandler
                 If result(0)("needs_parent_sample").ToString.ToUpper = "Y" Then
                     ' The error is placed on parent_sample_code even when the change came from
                     ' sample_type_code.
-                    AddError(e.Row, row.Table.Columns("parent_sample_code"), CType(66, EddErrors))
+                    AddError(e.Row, row.Table.Columns("parent_sample_code"), EddErrors.Err66)
                 Else
-                    RemoveError(e.Row, row.Table.Columns("parent_sample_code"), CType(66, EddErrors))
+                    RemoveError(e.Row, row.Table.Columns("parent_sample_code"), EddErrors.Err66)
                 End If
             Else
                 ' A sample type missing from rt_sample_type does not flag the row.
-                RemoveError(e.Row, row.Table.Columns("parent_sample_code"), CType(66, EddErrors))
+                RemoveError(e.Row, row.Table.Columns("parent_sample_code"), EddErrors.Err66)
             End If
         Else
-            RemoveError(e.Row, row.Table.Columns("parent_sample_code"), CType(66, EddErrors))
+            RemoveError(e.Row, row.Table.Columns("parent_sample_code"), EddErrors.Err66)
         End If
     End Sub
 
@@ -559,9 +559,9 @@ Partial Public Class WELVORAHandler
         If row.IsNull("detection_limit_unit") AndAlso _
             (Not (row.IsNull("quantitation_limit") AndAlso row.IsNull("reporting_detection_limit")) OrElse _
                 Not row.IsNull("method_detection_limit")) Then
-            AddError(e.Row, e.Row.Table.Columns("detection_limit_unit"), CType(66, EddErrors))
+            AddError(e.Row, e.Row.Table.Columns("detection_limit_unit"), EddErrors.Err66)
         Else
-            RemoveError(e.Row, e.Row.Table.Columns("detection_limit_unit"), CType(66, EddErrors))
+            RemoveError(e.Row, e.Row.Table.Columns("detection_limit_unit"), EddErrors.Err66)
         End If
     End Sub
 
@@ -579,14 +579,14 @@ Partial Public Class WELVORAHandler
         ' cleared. For example, result_value 12 with a null unit flags result_unit and clears
         ' result_value. If both are set or both are null, both errors are cleared.
         If (Not row.IsNull("result_value") AndAlso row.IsNull("result_unit")) Then
-            AddError(e.Row, e.Row.Table.Columns("result_unit"), CType(66, EddErrors))
-            RemoveError(e.Row, e.Row.Table.Columns("result_value"), CType(66, EddErrors))
+            AddError(e.Row, e.Row.Table.Columns("result_unit"), EddErrors.Err66)
+            RemoveError(e.Row, e.Row.Table.Columns("result_value"), EddErrors.Err66)
         ElseIf (row.IsNull("result_value") AndAlso Not row.IsNull("result_unit")) Then
-            AddError(e.Row, e.Row.Table.Columns("result_value"), CType(66, EddErrors))
-            RemoveError(e.Row, e.Row.Table.Columns("result_unit"), CType(66, EddErrors))
+            AddError(e.Row, e.Row.Table.Columns("result_value"), EddErrors.Err66)
+            RemoveError(e.Row, e.Row.Table.Columns("result_unit"), EddErrors.Err66)
         Else
-            RemoveError(e.Row, e.Row.Table.Columns("result_unit"), CType(66, EddErrors))
-            RemoveError(e.Row, e.Row.Table.Columns("result_value"), CType(66, EddErrors))
+            RemoveError(e.Row, e.Row.Table.Columns("result_unit"), EddErrors.Err66)
+            RemoveError(e.Row, e.Row.Table.Columns("result_value"), EddErrors.Err66)
         End If
     End Sub
 
