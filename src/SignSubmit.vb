@@ -100,9 +100,7 @@ Public Class SignSubmit
             ' writes only the flag and leaves the stored user and password in place.
             If chkSavePassword.Checked Then
                 u.SetValue(prefix & "_SignedEDDUser", UserName)
-                If chkSavePassword.Checked Then
-                    u.SetValue(prefix & "_SignedEDDPassword", HashedPwd)
-                End If
+                u.SetValue(prefix & "_SignedEDDPassword", HashedPwd)
                 u.SetValue(prefix & "_SignedEDDSaveChecked", "True")
             Else
                 u.SetValue(prefix & "_SignedEDDSaveChecked", "False")
@@ -251,7 +249,6 @@ Public Class SignSubmit
                 Exit Sub
             End Try
 
-            edpSubmit = Nothing
 
             BackgroundWorker1.ReportProgress(0, "Complete.")
             Message.Show(String.Format("Your EDD ({0}) has been successfully submitted.  Please check your email for further information.", filename), Message.Type.Info, "", MessageBoxButtons.OK, MessageBoxDefaultButton.Button1)

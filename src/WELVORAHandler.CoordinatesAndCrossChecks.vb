@@ -29,7 +29,6 @@ Partial Public Class WELVORAHandler
             RemoveError(e.Row, e.Row.Table.Columns("easting"), EddErrors.Err159)
             RemoveError(e.Row, e.Row.Table.Columns("northing"), EddErrors.Err159)
         End If
-        r = Nothing
     End Sub
 
     Friend Sub ERR160(ByVal e As DataColumnChangeEventArgs)
@@ -43,7 +42,6 @@ Partial Public Class WELVORAHandler
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Missing_loc_num_NA)
         End If
-        row = Nothing
     End Sub
 
 #End Region
@@ -80,7 +78,7 @@ Partial Public Class WELVORAHandler
 
     Public Sub ConvertCoord(ByVal e As DataColumnChangeEventArgs)
         Dim easting, northing, latitude, longitude As Double
-        Dim xCol, yCol, lonCol, latCol As Object
+        Dim xCol, yCol, lonCol, latCol As String
 
         ' The three location tables use easting/northing and every other table uses
         ' x_coord/y_coord. Location, BasicLoc and VI_Locations must be set before any event
@@ -159,7 +157,6 @@ Partial Public Class WELVORAHandler
             dr(yCol) = xy(1)
             _DoConversion = True
         End If
-        dr = Nothing
     End Sub
 
     Private Sub PopulateChemicalName(ByVal e As System.Data.DataColumnChangeEventArgs)
@@ -179,8 +176,6 @@ Partial Public Class WELVORAHandler
             End If
 
         End If
-        dr = Nothing
-        Return
 
     End Sub
 

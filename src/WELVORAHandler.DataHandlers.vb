@@ -21,8 +21,6 @@ Partial Public Class WELVORAHandler
         Try
             _formatDefinition = Efd
 
-            _formatDefinition = Efd
-
             Me.DataProvider = Efd.Tables("DataProvider_v5")
             Me.Subfacility = Efd.Tables("Subfacility_v5")
             Me.Location = Efd.Tables("Location_v5")
@@ -166,13 +164,9 @@ Partial Public Class WELVORAHandler
                         ' instead of adding to them.
                         Efd.package.Tables("dt_facility").Clear()
 
-                        Dim selectStatement As String
-
-                        selectStatement = "select * from dt_facility"
-
                         ' The query is a fixed string with no user input, wrapped as required by
                         ' Fill.
-                        Efd.package.Connection.Fill(Efd.package, "dt_facility", New SafeSqlString(selectStatement))
+                        Efd.package.Connection.Fill(Efd.package, "dt_facility", New SafeSqlString("select * from dt_facility"))
                     End If
 
                 End If

@@ -67,14 +67,14 @@ Partial Public Class WELVORAHandler
         Dim row As DataRow
         ' Runs ERR151 again for the loc_type of every remaining location row after a delete, so
         ' its result reflects the current rows; Select leaves out rows marked deleted.
-        For Each row In CType(Location, DataTable).Select()
+        For Each row In Location.Select()
             ERR151(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row.Item("loc_type")))
         Next
     End Sub
     Private Sub GridRefreshTableCleared(ByVal sender As Object, ByVal e As System.Data.DataTableClearEventArgs)
         Dim row As DataRow
         ' Same as after a delete, run when the table is cleared.
-        For Each row In CType(Location, DataTable).Select()
+        For Each row In Location.Select()
             ERR151(New DataColumnChangeEventArgs(row, row.Table.Columns("loc_type"), row.Item("loc_type")))
         Next
     End Sub

@@ -48,7 +48,7 @@ Partial Public Class WELVORAHandler
 			ElseIf table = Subfacility.TableName Then
 				Subfacility_Refresh(sender, e, edp)
 
-			ElseIf table = CType(Location, DataTable).TableName Then
+			ElseIf table = Location.TableName Then
 				' An edit in Location also re-runs the checks of its related tables so their
 				' errors follow the new value.
 				Location_Refresh(sender, e, edp)
@@ -69,7 +69,7 @@ Partial Public Class WELVORAHandler
 			ElseIf table = Lithology.TableName Then
 				Lithology_Refresh(sender, e, edp)
 
-			ElseIf table = CType(Well, DataTable).TableName Then
+			ElseIf table = Well.TableName Then
 				BasicWell_Refresh(sender, e, edp)
 				Well_Refresh(sender, e, edp)
 				Location_Refresh(sender, e, edp)
@@ -113,7 +113,7 @@ Partial Public Class WELVORAHandler
 			ElseIf table = BasicLoc.TableName Then
 				BasicLoc_Refresh(sender, e, edp)
 
-			ElseIf table = CType(BasicWell, DataTable).TableName Then
+			ElseIf table = BasicWell.TableName Then
 				BasicWell_Refresh(sender, e, edp)
 				Well_Refresh(sender, e, edp)
 				Location_Refresh(sender, e, edp)
@@ -135,10 +135,10 @@ Partial Public Class WELVORAHandler
 			ElseIf table = VI_Building_Inspection.TableName Then
 				VI_Building_Inspection_Refresh(sender, e, edp)
 
-			ElseIf table = CType(VI_Locations, DataTable).TableName Then
+			ElseIf table = VI_Locations.TableName Then
 				VI_Locations_Refresh(sender, e, edp)
 
-			ElseIf table = CType(VI_Outdoor_Locations, DataTable).TableName Then
+			ElseIf table = VI_Outdoor_Locations.TableName Then
 				VI_Outdoor_Locations_Refresh(sender, e, edp)
 				VI_Locations_Refresh(sender, e, edp)
 

@@ -203,7 +203,6 @@ Partial Public Class WELVORAHandler
                 Else
                     RemoveError(e.Row, EddErrors.Err65)
                 End If
-                batchRow = Nothing
             Else
                 ' Any null key column means the lookup cannot be built, so ERR65 is removed
                 ' instead of being left over from an earlier value.

@@ -87,7 +87,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), EddErrors.Err19)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR27(ByVal e As DataColumnChangeEventArgs)
@@ -98,7 +97,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("datum_start_date"), EddErrors.Err66)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR28(ByVal e As DataColumnChangeEventArgs)
@@ -108,7 +106,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("depth_to_top_of_screen"), EddErrors.Err66)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR30(ByVal e As DataColumnChangeEventArgs)
@@ -120,7 +117,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("interpreted_qualifiers"), EddErrors.Err102)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR31(ByVal e As DataColumnChangeEventArgs)
@@ -130,7 +126,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("depth_unit"), EddErrors.Err66)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR32(ByVal e As DataColumnChangeEventArgs)
@@ -141,7 +136,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("uncertainty"), EddErrors.Err66)
         End If
-        row = Nothing
     End Sub
 
     Friend Sub ERR301(ByVal e As DataColumnChangeEventArgs)
@@ -154,7 +148,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("validator_qualifiers"), EddErrors.Err44)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR33(ByVal e As DataColumnChangeEventArgs)
@@ -166,7 +159,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err22)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR34(ByVal e As DataColumnChangeEventArgs)
@@ -188,7 +180,6 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("start_depth"), EddErrors.Err23)
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("end_depth"), EddErrors.Err23)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR35(ByVal e As DataColumnChangeEventArgs)
@@ -208,7 +199,6 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_unit"), EddErrors.Err24)
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("depth_measure_method"), EddErrors.Err24)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -243,7 +233,6 @@ Partial Public Class WELVORAHandler
         If row("result_unit").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("result_unit"), EddErrors.Err66)
         If row("screen_result").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("screen_result"), EddErrors.Err66)
         If row("cas_rn").ToString() <> String.Empty Then MyBase.RemoveError(e.Row, row.Table.Columns("cas_rn"), EddErrors.Err66)
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -306,7 +295,6 @@ Partial Public Class WELVORAHandler
             End If
         Catch ex As Exception
         End Try
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -334,7 +322,6 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, e.Row.Table.Columns(xColumn), EddErrors.Err28)
             MyBase.RemoveError(e.Row, e.Row.Table.Columns(yColumn), EddErrors.Err28)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR39(ByVal e As DataColumnChangeEventArgs)
@@ -344,7 +331,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("foundation_thickness_unit"), EddErrors.Err66)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -363,7 +349,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns(lengthCol), EddErrors.Err101)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -384,7 +369,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err29)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR42(ByVal e As DataColumnChangeEventArgs)
@@ -396,7 +380,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("abandonment_date"), EddErrors.Err30)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR43(ByVal e As DataColumnChangeEventArgs)
@@ -416,7 +399,6 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("top_casing_elev"), EddErrors.Err31)
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("datum_collection_method_code"), EddErrors.Err31)
         End If
-        row = Nothing
     End Sub
 
     Private Sub ERR45(ByVal e As DataColumnChangeEventArgs)
@@ -430,7 +412,6 @@ Partial Public Class WELVORAHandler
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_depth"), EddErrors.Err33)
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("water_level_elev"), EddErrors.Err33)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -452,7 +433,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("parent_sample_code"), EddErrors.Err34)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -471,7 +451,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_matrix_code"), EddErrors.Err35)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -481,8 +460,8 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR48(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         If Not row.IsNull("sample_matrix_code") AndAlso Not row.IsNull("sample_type_code") Then
-            Dim matrixCode As Object = row("sample_matrix_code").ToString().ToUpperInvariant()
-            Dim typeCode As Object = row("sample_type_code").ToString().ToUpperInvariant()
+            Dim matrixCode As String = row("sample_matrix_code").ToString().ToUpperInvariant()
+            Dim typeCode As String = row("sample_type_code").ToString().ToUpperInvariant()
             If (matrixCode = "WG" OrElse matrixCode = "SO") AndAlso (typeCode = "TB" OrElse typeCode = "EB" OrElse typeCode = "FB") Then
                 MyBase.AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err36)
             Else
@@ -491,7 +470,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err36)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -552,7 +530,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err105)
         End If
-        row = Nothing
     End Sub
 
     ''' <summary>
@@ -572,7 +549,6 @@ Partial Public Class WELVORAHandler
         Else
             MyBase.RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Err37)
         End If
-        row = Nothing
     End Sub
 
 End Class

@@ -57,7 +57,6 @@ Partial Public Class WELVORAHandler
             r(stateCodeField) = row(0)("state_code")
             skipStatePopulate = False
         End If
-        r = Nothing
     End Sub
 
 

@@ -383,9 +383,7 @@ Partial Public Class WELVORAHandler
                 '
                 ' Store a reference to the Analytes table in the DataSet
                 '
-                Dim tbl As DataSet = _formatDefinition.package
-                Dim AnalyteTable As DataTable
-                AnalyteTable = tbl.Tables("rt_analyte")
+                Dim AnalyteTable As DataTable = _formatDefinition.package.Tables("rt_analyte")
 
                 '
                 ' Perform a lookup for the cas_rn by chemical name
@@ -459,7 +457,7 @@ Partial Public Class WELVORAHandler
                 '
                 ' see if we've found the first non-comment row preceeding...
                 '
-                If tbl.IsCommentRow(CType(tbl, DataTable).Rows(i)) = False Then
+                If tbl.IsCommentRow(tbl.Rows(i)) = False Then
                     '
                     ' ... if so, add an error and exit
                     '
@@ -498,9 +496,7 @@ Partial Public Class WELVORAHandler
         If row("sample_type_code") IsNot DBNull.Value AndAlso row("parent_sample_code") Is DBNull.Value Then
 
             ' Store a reference to the rt_sample_type table in the DataSet
-            Dim tbl As DataSet = _formatDefinition.package
-            Dim sampletype As DataTable
-            sampletype = tbl.Tables("rt_sample_type")
+            Dim sampletype As DataTable = _formatDefinition.package.Tables("rt_sample_type")
 
             ' Perform a lookup for the sample type code 
             Dim result() As DataRow

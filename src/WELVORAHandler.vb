@@ -208,8 +208,7 @@ Partial Public Class WELVORAHandler
         ' Err176 checks surface elevation against this minimum and maximum pair.
         SurfElevBounds.Add(New surfElevLimits(-500, 500))
 
-        ' "STRING".GetType is System.String, so this column is typed the same as GetType(String).
-        dbSamples.Columns.Add("sys_sample_code", "STRING".GetType)
+        dbSamples.Columns.Add("sys_sample_code", GetType(String))
         dbSamples.Columns.Add("sample_date", GetType(Date))
         ' Only sys_sample_code is the key, so one code can hold one sample_date. Adding a second
         ' row with the same code raises a ConstraintException instead of storing another date.
