@@ -14,7 +14,7 @@ Public Class SignSubmit
 
     Public EddFormat As EddFormatDefinition      ' save Edd Format Definition for edd save
 
-    Dim dtFacilityFiltered As DataTable = Nothing
+    Dim dtProgramCodes As DataTable = Nothing
     Dim hasFacilityTable As Boolean = False
 
 #End Region
@@ -196,21 +196,21 @@ Public Class SignSubmit
 
             Dim buffer As Byte() = memStream.ToArray
             Dim size As Integer = buffer.Length
-            Dim s As Integer, p As Double
-            s = 0
-            p = 0
+            Dim sent As Integer, reportedShare As Double
+            sent = 0
+            reportedShare = 0
 
             ' An empty package skips the loop and goes straight to sendBytesFinal.
-            While s < size
+            While sent < size
 
                 If BackgroundWorker1.CancellationPending = True Then Exit Sub
 
                 Dim bufferChunk As Byte()
                 ' Only the last, shorter piece goes through here. For 10000 bytes: 4096, 4096,
                 ' then 1808 bytes and a 100% report.
-                If size - s < 4096 Then
-                    ReDim bufferChunk(size - s - 1)
-                    Array.Copy(buffer, s, bufferChunk, 0, size - s)
+                If size - sent < 4096 Then
+                    ReDim bufferChunk(size - sent - 1)
+                    Array.Copy(buffer, sent, bufferChunk, 0, size - sent)
 
                     edpSubmit.sendBytes(pid, 0, bufferChunk.Length, bufferChunk)
                     ' update progress bar at end
@@ -219,18 +219,18 @@ Public Class SignSubmit
                     Exit While
                 Else
                     ReDim bufferChunk(4096 - 1)
-                    Array.Copy(buffer, s, bufferChunk, 0, 4096)
+                    Array.Copy(buffer, sent, bufferChunk, 0, 4096)
                 End If
 
                 edpSubmit.sendBytes(pid, 0, bufferChunk.Length, bufferChunk)
 
-                s = s + 4096
+                sent = sent + 4096
                 ' Reports only after at least 1% more has been sent. For 1,000,000 bytes each
                 ' chunk is about 0.41%, so every third chunk reports.
-                If (s / size) - p >= 0.01 Then
+                If (sent / size) - reportedShare >= 0.01 Then
                     'send 1% updates 
-                    BackgroundWorker1.ReportProgress(CInt((s / size) * 100))
-                    p = s / size
+                    BackgroundWorker1.ReportProgress(CInt((sent / size) * 100))
+                    reportedShare = sent / size
                 End If
             End While
 
@@ -316,12 +316,12 @@ Public Class SignSubmit
 
         If hasFacilityTable Then
             ' Distinct program codes are built once and reused if Load runs again.
-            If dtFacilityFiltered Is Nothing Then
+            If dtProgramCodes Is Nothing Then
                 Dim view As DataView = New DataView(EddFormat.package.Tables("dt_facility"))
-                dtFacilityFiltered = view.ToTable(True, "program_code")
+                dtProgramCodes = view.ToTable(True, "program_code")
             End If
 
-            cbxProgramCode.DataSource = dtFacilityFiltered
+            cbxProgramCode.DataSource = dtProgramCodes
             cbxProgramCode.DisplayLayout.Bands(0).ColHeadersVisible = False
             cbxProgramCode.DisplayLayout.Bands(0).Columns("program_code").Width = cbxProgramCode.Width
 

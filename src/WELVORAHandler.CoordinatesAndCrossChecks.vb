@@ -34,10 +34,10 @@ Partial Public Class WELVORAHandler
     Friend Sub ERR160(ByVal e As DataColumnChangeEventArgs)
         Dim row As DataRow = e.Row
         'Check sample_type_code
-        Dim LocType As String = row("sample_type_code").ToString()
+        Dim sampleType As String = row("sample_type_code").ToString()
         ' "N" is matched regardless of case. Only a null sys_loc_code counts as missing, not an
         ' empty string, and the error is attached to sample_type_code.
-        If LocType.ToUpper() = "N" AndAlso row.IsNull("sys_loc_code") Then
+        If sampleType.ToUpper() = "N" AndAlso row.IsNull("sys_loc_code") Then
             AddError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Missing_loc_num_NA)
         Else
             RemoveError(e.Row, e.Row.Table.Columns("sample_type_code"), EddErrors.Missing_loc_num_NA)
@@ -165,12 +165,12 @@ Partial Public Class WELVORAHandler
         'Populates chemical name based on entered CASRN----
         If Not dr.IsNull("cas_rn") AndAlso dr("cas_rn").ToString().Length > 0 _
             AndAlso _formatDefinition.package.Tables.Contains("rt_analyte") Then
-            Dim RT_PARAMETER As DataTable = _formatDefinition.package.Tables("rt_analyte")
+            Dim analyteTable As DataTable = _formatDefinition.package.Tables("rt_analyte")
 
             ' Apostrophes are doubled so a CAS number containing one still forms a valid Select
             ' filter. If several analytes share the number, the first row returned supplies the
             ' name. With no match, chemical_name keeps its current value.
-            Dim drCollection() As DataRow = RT_PARAMETER.Select(String.Format("cas_rn='{0}'", dr("cas_rn").ToString.Replace("'", "''")))
+            Dim drCollection() As DataRow = analyteTable.Select(String.Format("cas_rn='{0}'", dr("cas_rn").ToString.Replace("'", "''")))
             If drCollection.Length > 0 Then
                 dr("chemical_name") = drCollection(0)("chemical_name")
             End If

@@ -26,7 +26,7 @@ Public Partial Class WELVORAHandler
 
     ''' <summary>
     ''' Water level rows from the basic table carry no dip_or_elevation column and are always
-    ''' treated as "dip". After the first lookup, the case is remembered in IsUpperOrLower and
+    ''' treated as "dip". After the first lookup, the case is remembered in dipOrElevationCase and
     ''' foundCase, so the database is queried at most once. If anything in this fails, the value is
     ''' returned with its case unchanged.
     ''' </summary>
@@ -43,7 +43,7 @@ Public Partial Class WELVORAHandler
             End If
         End With
         Try
-            Select Case IsUpperOrLower.ToUpper
+            Select Case dipOrElevationCase.ToUpper
                 Case "UPPER"
                     Return dipOrElevation.ToUpper
                 Case "LOWER"
@@ -58,10 +58,10 @@ Public Partial Class WELVORAHandler
                     foundCase = True
                     Select Case caseSensitivity.ToUpper
                         Case "UPPER"
-                            IsUpperOrLower = "UPPER"
+                            dipOrElevationCase = "UPPER"
                             Return dipOrElevation.ToUpper
                         Case "LOWER"
-                            IsUpperOrLower = "LOWER"
+                            dipOrElevationCase = "LOWER"
                             Return dipOrElevation.ToLower
                         Case Else
                             Return dipOrElevation
@@ -168,8 +168,8 @@ Public Partial Class WELVORAHandler
     ''' test id without filtering dt_test again. Returns -1 when no dt_test row matches.
     ''' </summary>
     Public Function GetResultTestID(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As Integer
-        Static SecondTestKey As TestAlternateKey
-        Static ThirdCount As Integer
+        Static cachedTestKey As TestAlternateKey
+        Static cachedTestId As Integer
         Dim testView As DataView
         Dim key As TestAlternateKey
         ' Field results have no method, test type or analysis date columns, so they are keyed as
@@ -189,8 +189,8 @@ Public Partial Class WELVORAHandler
             key.test_type = eddRow.Item("test_type").ToString
             key.column_number = eddRow.Item("column_number").ToString
         End If
-        If Not SecondTestKey.Equals(key) Then
-            SecondTestKey = key
+        If Not cachedTestKey.Equals(key) Then
+            cachedTestKey = key
             Dim filter As New StringBuilder(255)
             filter.Append("sample_id = '" & key.sample_id & "' AND analytic_method = '" & key.analytic_method.Replace("'", "''") & "' ")
             ' A null date arrives as Date.MinValue and is left out of the filter, so it matches a
@@ -213,12 +213,12 @@ Public Partial Class WELVORAHandler
             testView = targetRow.Table.DataSet.Tables("dt_test").DefaultView
             testView.RowFilter = filter.ToString
             If testView.Count > 0 Then
-                ThirdCount = CInt(testView(0)("test_id"))
+                cachedTestId = CInt(testView(0)("test_id"))
             Else
-                ThirdCount = -1
+                cachedTestId = -1
             End If
         End If
-        Return ThirdCount
+        Return cachedTestId
     End Function
 
     ''' <summary>
@@ -562,15 +562,15 @@ Public Partial Class WELVORAHandler
 #Region " Add Code for COC here "
 
     Private Class BoundingBox
-        Public lat_min As Double
-        Public lat_max As Double
-        Public long_min As Double
-        Public long_max As Double
-        Public Sub New(ByVal LatMin As Double, ByVal LatMax As Double, ByVal LongMin As Double, ByVal LongMax As Double)
-            Me.lat_min = LatMin
-            Me.lat_max = LatMax
-            Me.long_min = LongMin
-            Me.long_max = LongMax
+        Public northing_min As Double
+        Public northing_max As Double
+        Public easting_min As Double
+        Public easting_max As Double
+        Public Sub New(ByVal NorthingMin As Double, ByVal NorthingMax As Double, ByVal EastingMin As Double, ByVal EastingMax As Double)
+            Me.northing_min = NorthingMin
+            Me.northing_max = NorthingMax
+            Me.easting_min = EastingMin
+            Me.easting_max = EastingMax
         End Sub
     End Class
     Private Class surfElevLimits

@@ -148,8 +148,8 @@ Partial Public Class WELVORAHandler
             AddHandler Me.BasicWell.RowChanged, AddressOf ERR151a
 
             ' Initialize our relation variables.
-            Smp_TrsQc = DirectCast(TestResultQC, EddTable).ParentRelations("FK_TestResultQC_Sample")
-            _samplesToTestResults = DirectCast(VI_TestResultsQC, EddTable).ParentRelations("FK_VI_TestResultQC_VI_Samples")
+            samplesToTestResults = DirectCast(TestResultQC, EddTable).ParentRelations("FK_TestResultQC_Sample")
+            viSamplesToTestResults = DirectCast(VI_TestResultsQC, EddTable).ParentRelations("FK_VI_TestResultQC_VI_Samples")
             Well_Location = Well.ParentRelations("FK_Location_Well")
             BasicWell_Location = BasicWell.ParentRelations("FK_Location_BasicWell")
 

@@ -26,40 +26,40 @@ Partial Public Class WELVORAHandler
         ' read.
         e.Cell.Value = Path.GetFileName(ofd.FileName)
 
-        PopulatedFileFields(e, ofd.FileName)
+        PopulateFileFields(e, ofd.FileName)
     End Sub
 
-    Private Sub PopulatedFileFields(e As Object, filename As String)
-        Dim files = e.cell.row.cells
+    Private Sub PopulateFileFields(e As Object, filename As String)
+        Dim cells = e.Cell.Row.Cells
 
         If File.Exists(filename) Then
-            Dim fc = CType(Me.Files.Columns("file_type"), EddColumn)
-            If fc.Lookup Is Nothing Then
+            Dim fileTypeColumn = CType(Me.Files.Columns("file_type"), EddColumn)
+            If fileTypeColumn.Lookup Is Nothing Then
                 ' With no lookup, the raw extension is stored, including its dot, such as ".pdf".
-                files.Item("file_type").value = Path.GetExtension(filename)
+                cells.Item("file_type").Value = Path.GetExtension(filename)
             Else
                 ' FindRows matches the extension against the sort key of the lookup view. The
                 ' first match supplies the file type.
-                Dim filetypes As DataRowView() = CType(fc.Lookup, DataView).FindRows(Path.GetExtension(filename))
+                Dim filetypes As DataRowView() = CType(fileTypeColumn.Lookup, DataView).FindRows(Path.GetExtension(filename))
                 If filetypes.Length > 0 Then
-                    files.Item("file_type").value = filetypes(0)("file_type")
+                    cells.Item("file_type").Value = filetypes(0)("file_type")
                 Else
-                    files.Item("file_type").value = Path.GetExtension(filename)
+                    cells.Item("file_type").Value = Path.GetExtension(filename)
                 End If
             End If
 
             ' This is the creation time, not the last write time.
-            files.Item("file_date").value = File.GetCreationTime(filename)
+            cells.Item("file_date").Value = File.GetCreationTime(filename)
 
             Dim uniEncoding As New UnicodeEncoding()
             ' Content holds the marker "edp.file::" plus the full path, encoded as UTF-16 and then
             ' Base64. It does not hold the file bytes.
-            files.item("content").value = Convert.ToBase64String(uniEncoding.GetBytes("edp.file::" & filename))
+            cells.Item("content").Value = Convert.ToBase64String(uniEncoding.GetBytes("edp.file::" & filename))
         Else
             'If file doesn't exist, set fields to null
-            files.Item("file_type").value = DBNull.Value
-            files.Item("file_date").value = DBNull.Value
-            files.Item("content").value = DBNull.Value
+            cells.Item("file_type").Value = DBNull.Value
+            cells.Item("file_date").Value = DBNull.Value
+            cells.Item("content").Value = DBNull.Value
         End If
     End Sub
 
@@ -98,45 +98,45 @@ Partial Public Class WELVORAHandler
         'if the sys_sample_code is the same using the previous one, 
         'otherwise select based on the sys_sample_code in the target tables
 
-        Static CachedString As String = String.Empty
-        Static FirstCount As Integer
-        Dim curGeoSampleCode As String
+        Static cachedSampleCode As String = String.Empty
+        Static cachedSampleId As Integer
+        Dim sampleCode As String
 
         If eddrow.Table.TableName = GeologySamples.TableName Then
-            curGeoSampleCode = eddrow("geo_sample_code").ToString()
+            sampleCode = eddrow("geo_sample_code").ToString()
         Else
-            curGeoSampleCode = eddrow("sys_sample_code").ToString()
+            sampleCode = eddrow("sys_sample_code").ToString()
         End If
 
         ' Static locals keep their value between calls, so rows that share a sample code in a row
         ' reuse the id without filtering again. The lookup runs only when the code changes, so
         ' grouping rows by sample code avoids repeated lookups.
-        If Not CachedString.Equals(curGeoSampleCode) Then
-            CachedString = curGeoSampleCode
+        If Not cachedSampleCode.Equals(sampleCode) Then
+            cachedSampleCode = sampleCode
             Dim dv As DataView = targetRow.Table.DataSet.Tables("dt_sample").DefaultView
             ' The shared DefaultView filter is saved here and restored below, so other users of
             ' the view see the filter they had before.
             Dim tempFilter As String = dv.RowFilter
-            dv.RowFilter = "sys_sample_code = '" + CachedString.Replace("'", "''") + "'"
+            dv.RowFilter = "sys_sample_code = '" + cachedSampleCode.Replace("'", "''") + "'"
             If dv.Count > 0 Then
-                FirstCount = CType(dv.Item(0)("sample_id"), Integer)
+                cachedSampleId = CType(dv.Item(0)("sample_id"), Integer)
             Else
                 If targetRow.Table.TableName.ToLowerInvariant() = "dt_sample" Then
                     ' A new id is drawn only when the row is being written to dt_sample itself.
                     ' Any other target table gets -1 when the sample is not found.
-                    FirstCount = _formatDefinition.package.Connection.NewId(EarthSoft.Common.Data.Connection.Ids.SampleId)
+                    cachedSampleId = _formatDefinition.package.Connection.NewId(EarthSoft.Common.Data.Connection.Ids.SampleId)
                 Else
-                    FirstCount = -1
+                    cachedSampleId = -1
                 End If
             End If
             dv.RowFilter = tempFilter
         End If
-        Return FirstCount
+        Return cachedSampleId
     End Function
 
     Public Function GetTestID(ByVal eddRow As DataRow, targetRow As DataRow) As Integer
-        Static FirstTestKey As TestAlternateKey
-        Static SecondCount As Integer
+        Static cachedTestKey As TestAlternateKey
+        Static cachedTestId As Integer
 
         Try
             Dim curTestAlternateKey As TestAlternateKey
@@ -162,8 +162,8 @@ Partial Public Class WELVORAHandler
 
             ' The key is compared field by field, so dt_test is searched again only when some part
             ' of the key differs from the previous call.
-            If Not FirstTestKey.Equals(curTestAlternateKey) Then
-                FirstTestKey = curTestAlternateKey
+            If Not cachedTestKey.Equals(curTestAlternateKey) Then
+                cachedTestKey = curTestAlternateKey
 
                 Dim testFilter As New Text.StringBuilder(255)
 
@@ -196,18 +196,18 @@ Partial Public Class WELVORAHandler
                 dv.RowFilter = testFilter.ToString()
 
                 If dv.Count > 0 Then
-                    SecondCount = CType(dv.Item(0)("test_id"), Integer)
+                    cachedTestId = CType(dv.Item(0)("test_id"), Integer)
 
                 Else
-                    SecondCount = -1
+                    cachedTestId = -1
                 End If
 
                 dv.RowFilter = tempFilter
             End If
         Catch ex As Exception
-            SecondCount = -1
+            cachedTestId = -1
         End Try
-        Return SecondCount
+        Return cachedTestId
     End Function
     'Dividing line between "XSD based methods" and "Normal methods"
     Public Function Populate_dt_static_props(eddRow As DataRow) As Boolean
@@ -418,7 +418,7 @@ Partial Public Class WELVORAHandler
     End Function
 
     Public Function GetSampleSysLocCode(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As String
-        Dim targetRow1 As DataRow = eddRow
+        Dim sourceRow As DataRow = eddRow
 
         If qcUpdateSysLocCode AndAlso Not eddRow.IsNull("parent_sample_code") AndAlso Not String.IsNullOrEmpty(eddRow("parent_sample_code").ToString()) _
            Then
@@ -428,17 +428,17 @@ Partial Public Class WELVORAHandler
             Dim parentRow As DataRow = targetRow.Table.Select(String.Format("sys_sample_code = '{0}'", eddRow("parent_sample_code").ToString().Replace("'", "''"))).FirstOrDefault()
 
             If parentRow IsNot Nothing Then
-                targetRow1 = parentRow
+                sourceRow = parentRow
             Else
                 parentRow = eddRow.Table.Select(String.Format("sys_sample_code = '{0}'", eddRow("parent_sample_code").ToString().Replace("'", "''"))).FirstOrDefault()
 
                 If parentRow IsNot Nothing Then
-                    targetRow1 = parentRow
+                    sourceRow = parentRow
                 End If
             End If
 
         End If
-        Return targetRow1.Item("sys_loc_code").ToString
+        Return sourceRow.Item("sys_loc_code").ToString
 
     End Function
 

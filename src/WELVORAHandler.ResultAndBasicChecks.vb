@@ -22,10 +22,10 @@ Partial Public Class WELVORAHandler
     Private Sub CheckTestResultQC(ByVal sender As Object, ByVal e As DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
             Case "analysis_date"
-                ' The same date rule is used for leachate_date, and both pass Smp_TrsQc as the
+                ' The same date rule is used for leachate_date, and both pass samplesToTestResults as the
                 ' sample-to-result relation.
-                ERR08(e, e.Column.ColumnName, Smp_TrsQc)
-                ERR64(e, Smp_TrsQc)
+                ERR08(e, e.Column.ColumnName, samplesToTestResults)
+                ERR64(e, samplesToTestResults)
             Case "analysis_location"
                 ERR25(e)
             Case "lab_name_code"
@@ -91,7 +91,7 @@ Partial Public Class WELVORAHandler
                 ERR68(e)
                 ERR70(e)
             Case "leachate_date"
-                ERR08(e, e.Column.ColumnName, Smp_TrsQc)
+                ERR08(e, e.Column.ColumnName, samplesToTestResults)
                 ERR58(e)
             Case "leachate_method"
                 ERR58(e)
@@ -99,7 +99,7 @@ Partial Public Class WELVORAHandler
                 ERR02(e)
                 ERR61(e)
             Case "prep_date"
-                ERR64(e, Smp_TrsQc)
+                ERR64(e, samplesToTestResults)
                 ERR530(e)
             Case "prep_method"
                 ERR530(e)
@@ -132,7 +132,7 @@ Partial Public Class WELVORAHandler
             Case "sys_sample_code"
                 ERR14(e)
                 ERR55(e)
-                ERR64(e, Smp_TrsQc)
+                ERR64(e, samplesToTestResults)
             Case "tic_retention_time"
                 ERR18(e)
                 ERR710(e)

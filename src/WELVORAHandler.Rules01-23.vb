@@ -113,8 +113,8 @@ Partial Public Class WELVORAHandler
         With e.Row
             ' Flags commas, pipes, carets, single quotes and double quotes. Being Static, the
             ' regex is built once per handler instance instead of on every change.
-            Static parenthesesRegex As New Regex("[,|\^\'\""]+")
-            If Not .IsNull(e.Column) AndAlso parenthesesRegex.IsMatch(.Item(e.Column).ToString) Then
+            Static forbiddenCharsRegex As New Regex("[,|\^\'\""]+")
+            If Not .IsNull(e.Column) AndAlso forbiddenCharsRegex.IsMatch(.Item(e.Column).ToString) Then
                 AddError(e.Row, e.Column, EddErrors.InvalidData)
             Else
                 RemoveError(e.Row, e.Column, EddErrors.InvalidData)
@@ -204,9 +204,9 @@ Partial Public Class WELVORAHandler
                 ' coordinates through the remark instead.
                 If yCoord <> 0 OrElse xCoord <> 0 Then
                     For Each cBound As BoundingBox In Me.CoordBounds
-                        ' The y value is tested against the lat bounds and x against the long
-                        ' bounds; one containing box is enough to clear the flag.
-                        If Not (yCoord < cBound.lat_min OrElse yCoord > cBound.lat_max OrElse xCoord < cBound.long_min OrElse xCoord > cBound.long_max) Then
+                        ' The y value is tested against the northing bounds and x against the
+                        ' easting bounds; one containing box is enough to clear the flag.
+                        If Not (yCoord < cBound.northing_min OrElse yCoord > cBound.northing_max OrElse xCoord < cBound.easting_min OrElse xCoord > cBound.easting_max) Then
                             isOutsideRange = False
                             Exit For
                         Else
@@ -398,12 +398,11 @@ Partial Public Class WELVORAHandler
     Private Sub ERR11(ByVal e As System.Data.DataColumnChangeEventArgs)
         With e.Row
 
-            ' sampTypeCode holds sample_matrix_code and matCode holds sample_type_code; depth data
-            ' is required for matrices SO, WG, WO and WS with sample type N or FD.
-            Dim sampTypeCode As String = .Item("sample_matrix_code").ToString.ToUpper
-            Dim matCode As String = .Item("sample_type_code").ToString.ToUpper
+            ' Depth data is required for matrices SO, WG, WO and WS with sample type N or FD.
+            Dim matrixCode As String = .Item("sample_matrix_code").ToString.ToUpper
+            Dim sampleTypeCode As String = .Item("sample_type_code").ToString.ToUpper
 
-            If (sampTypeCode = "SO" OrElse sampTypeCode = "WG" OrElse sampTypeCode = "WO" OrElse sampTypeCode = "WS") AndAlso (matCode = "N" OrElse matCode = "FD") Then
+            If (matrixCode = "SO" OrElse matrixCode = "WG" OrElse matrixCode = "WO" OrElse matrixCode = "WS") AndAlso (sampleTypeCode = "N" OrElse sampleTypeCode = "FD") Then
                 If .IsNull("start_depth") Then
                     AddError(e.Row, e.Row.Table.Columns("start_depth"), EddErrors.MissingDepthData)
                 Else
@@ -568,7 +567,7 @@ Partial Public Class WELVORAHandler
                 RemoveError(e.Row, EddErrors.MissingChildRecords)
             Else
                 'Check if has Qc Child 
-                Dim rows As DataRow() = Smp_TrsQc.GetChildRows(e.Row)
+                Dim rows As DataRow() = samplesToTestResults.GetChildRows(e.Row)
                 If rows.Length > 0 Then
                     RemoveError(e.Row, EddErrors.MissingChildRecords)
                 Else

@@ -210,34 +210,34 @@ Partial Public Class WELVORAHandler
         ' Returns before any check when the parent sample table is empty, so an Err49 already on
         ' the row stays as it is.
         If (e.Row.Table.TableName = TestResultQC.TableName AndAlso Sample.Rows.Count <= 0) OrElse (e.Row.Table.TableName = VI_TestResultsQC.TableName AndAlso VI_Samples.Rows.Count <= 0) Then Return
-        Dim samplerow1 As DataRow = Nothing
+        Dim parentSampleRow As DataRow = Nothing
         ' Results in TestResultQC are checked against the cached Sample row and those in
         ' VI_TestResultsQC against the cached VI sample row.
         If e.Row.Table.TableName = TestResultQC.TableName Then
-            samplerow1 = sampleRow
+            parentSampleRow = sampleRow
         Else
-            samplerow1 = viSampleRow
+            parentSampleRow = viSampleRow
         End If
         With e.Row
             Try
-                Dim pd As DateTime
-                Dim sd As DateTime
-                Dim ad As DateTime
+                Dim prepDate As DateTime
+                Dim sampleDate As DateTime
+                Dim analysisDate As DateTime
                 If (Not .IsNull("prep_date") AndAlso Not .IsNull("analysis_date") AndAlso Not .IsNull("sys_sample_code")) Then
                     ' The cached parent row is used only when its sys_sample_code matches this
                     ' row's, otherwise the parent is looked up through the relation passed in.
-                    If samplerow1 Is Nothing OrElse Not samplerow1.Item("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
-                        samplerow1 = relation.GetParentRow(e.Row)
+                    If parentSampleRow Is Nothing OrElse Not parentSampleRow.Item("sys_sample_code").ToString.Equals(.Item("sys_sample_code")) Then
+                        parentSampleRow = relation.GetParentRow(e.Row)
                         ' Without a parent sample the date order cannot be checked, and any
                         ' existing Err49 is left as it is.
-                        If samplerow1 Is Nothing Then
+                        If parentSampleRow Is Nothing Then
                             Return
                         End If
                     End If
                     ' prep_date must fall between sample_date and analysis_date, with both ends
                     ' allowed, so a prep date equal to either passes. If any of the three dates
                     ' fails to parse, Err49 is cleared rather than raised.
-                    If (Not samplerow1.IsNull("sample_date") AndAlso DateTime.TryParse(.Item("prep_date").ToString, pd) AndAlso DateTime.TryParse(samplerow1.Item("sample_date").ToString, sd) AndAlso DateTime.TryParse(.Item("analysis_date").ToString, ad) AndAlso (pd.CompareTo(sd) < 0 OrElse pd.CompareTo(ad) > 0)) Then
+                    If (Not parentSampleRow.IsNull("sample_date") AndAlso DateTime.TryParse(.Item("prep_date").ToString, prepDate) AndAlso DateTime.TryParse(parentSampleRow.Item("sample_date").ToString, sampleDate) AndAlso DateTime.TryParse(.Item("analysis_date").ToString, analysisDate) AndAlso (prepDate.CompareTo(sampleDate) < 0 OrElse prepDate.CompareTo(analysisDate) > 0)) Then
                         AddError(e.Row, .Table.Columns("prep_date"), EddErrors.Err49)
                     Else
                         RemoveError(e.Row, .Table.Columns("prep_date"), EddErrors.Err49)
@@ -334,8 +334,8 @@ Partial Public Class WELVORAHandler
                     ' Location codes are resolved in a fixed order. First the VI locations file,
                     ' then no connection (an error), then the loaded dt_location rows, then codes
                     ' already confirmed, and only then a database query.
-                    Dim viRows As DataRow = VI_Locations.Rows.Find(sys_loc_code)
-                    If Not viRows Is Nothing Then
+                    Dim viRow As DataRow = VI_Locations.Rows.Find(sys_loc_code)
+                    If Not viRow Is Nothing Then
                         ' In VI_Locations
                         RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err59)
                         Return
@@ -393,8 +393,8 @@ Partial Public Class WELVORAHandler
                 Dim building_code As String = .Item("building_code").ToString
                 ' Building codes are resolved in the same order as locations in ERR71, using the
                 ' VI building address file, dt_subfacility and the dbSubfacilities cache.
-                Dim viRows As DataRow = VI_Bldg_Address.Rows.Find(building_code)
-                If Not viRows Is Nothing Then
+                Dim viRow As DataRow = VI_Bldg_Address.Rows.Find(building_code)
+                If Not viRow Is Nothing Then
                     ' In VI_Bldg
                     RemoveError(e.Row, e.Row.Table.Columns("building_code"), EddErrors.Err60)
                     Return

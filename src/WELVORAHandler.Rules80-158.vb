@@ -218,8 +218,8 @@ Partial Public Class WELVORAHandler
                     AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Return
                 End If
-                Dim drLocn = Subfacility.Rows.Find(parentSubfacCode)
-                If drLocn IsNot Nothing Then
+                Dim parentRow = Subfacility.Rows.Find(parentSubfacCode)
+                If parentRow IsNot Nothing Then
                     RemoveError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Return
                 End If
@@ -228,8 +228,8 @@ Partial Public Class WELVORAHandler
                 If Not dbSubfacilities.Contains(parentSubfacCode) AndAlso Not _formatDefinition.package.Connection Is Nothing Then
                     ' Apostrophes are doubled to keep the code inside the SQL literal, so A'1 is
                     ' sent as 'A''1'. FacilityId goes in unquoted.
-                    Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacCode.Replace("'", "''")))
-                    If ex Is Nothing Then
+                    Dim dbCode = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select subfacility_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, parentSubfacCode.Replace("'", "''")))
+                    If dbCode Is Nothing Then
                         AddError(e.Row, e.Row.Table.Columns("parent_subfacility_code"), EddErrors.Err127)
                     Else
                         dbSubfacilities.Add(parentSubfacCode)
@@ -498,8 +498,8 @@ Partial Public Class WELVORAHandler
                         If _formatDefinition.package.Tables("dt_location").Select(String.Format("facility_id={0} and sys_loc_code='{1}'",
                                 _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''"))).Length = 0 Then
                             If Not dbSysLocCodes.Contains(locCode) Then
-                                Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_location where facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''")))
-                                If ex IsNot Nothing Then
+                                Dim dbCode = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_location where facility_id={0} and sys_loc_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''")))
+                                If dbCode IsNot Nothing Then
                                     dbSysLocCodes.Add(locCode)
                                     isInDb = True
                                     RemoveError(e.Row, e.Row.Table.Columns("sys_loc_code"), EddErrors.Err191)
@@ -580,8 +580,8 @@ Partial Public Class WELVORAHandler
                     If _formatDefinition.package.Connection IsNot Nothing Then
                         If _formatDefinition.package.Tables("dt_subfacility").Select(String.Format("facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''"))).Length = 0 Then
                             If Not dbSubfacilities.Contains(locCode) Then
-                                Dim ex = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''")))
-                                If ex Is Nothing Then
+                                Dim dbCode = _formatDefinition.package.Connection.ExecuteScalar(String.Format("select sys_loc_code from dt_subfacility where facility_id={0} and subfacility_code='{1}'", _formatDefinition.package.Connection.FacilityId, locCode.Replace("'", "''")))
+                                If dbCode Is Nothing Then
                                     ' This may still be reversed below: a match in the
                                     ' submission's Location table (isInCache) removes error 32 at
                                     ' the final test.

@@ -24,30 +24,30 @@ Partial Public Class WELVORAHandler
         ' flag makes that nested call return at once instead of repeating the lookup and write.
         If skipStatePopulate Then Exit Sub
         Dim r As DataRow = e.Row
-        Dim ncofield, stateCodeField As String
+        Dim countyField, stateCodeField As String
         ' Location, VI_Locations and BasicLoc must all be assigned before any row changes, because
         ' their TableName is read here in turn.
         If e.Row.Table.TableName = Location.TableName Then
-            ncofield = "loc_county_code"
+            countyField = "loc_county_code"
             stateCodeField = "loc_state_code"
         ElseIf e.Row.Table.TableName = VI_Locations.TableName Then
-            ncofield = "loc_county_code"
+            countyField = "loc_county_code"
             stateCodeField = "loc_state_code"
         ElseIf e.Row.Table.TableName = BasicLoc.TableName Then
-            ncofield = "loc_county_code"
+            countyField = "loc_county_code"
             stateCodeField = "loc_state_code"
         Else
-            ncofield = "county"
+            countyField = "county"
             stateCodeField = "state"
         End If
         ' A null or empty county, or a package without rt_county, leaves the state value as it is.
-        If r.IsNull(ncofield) OrElse r(ncofield).ToString.Length <= 0 OrElse (Not _formatDefinition.package.Tables.Contains("rt_county")) Then Exit Sub
+        If r.IsNull(countyField) OrElse r(countyField).ToString.Length <= 0 OrElse (Not _formatDefinition.package.Tables.Contains("rt_county")) Then Exit Sub
 
         Dim rtcounty As DataTable
         rtcounty = _formatDefinition.package.Tables("rt_county")
         ' Single quotes are doubled so the county value stays one literal in the filter
         ' expression. For example, A'B becomes county_code='A''B'.
-        Dim row() As DataRow = rtcounty.Select(String.Format("county_code='{0}'", r(ncofield).ToString.Replace("'", "''")))
+        Dim row() As DataRow = rtcounty.Select(String.Format("county_code='{0}'", r(countyField).ToString.Replace("'", "''")))
         ' No match leaves the state untouched. When several rows share the county code, only the
         ' first row's state_code is used.
         If row.Length > 0 Then

@@ -16,11 +16,10 @@ Partial Public Class WELVORAHandler
             ' Passes the building_code cell, not the edited cell, so the building is rechecked
             ' whenever the location changes.
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("building_code"))
-            Dim drs As DataRow
             ' Find needs a primary key on VI_Locations and returns Nothing for an unknown code, so
             ' only known locations refresh the grid.
-            drs = VI_Locations.Rows.Find(e.Cell.Text)
-            If Not drs Is Nothing Then
+            Dim locationRow As DataRow = VI_Locations.Rows.Find(e.Cell.Text)
+            If Not locationRow Is Nothing Then
                 edp.RefreshGrid(edp.mgrds_EDD.Item(VI_Locations.TableName), False)
             End If
         End If

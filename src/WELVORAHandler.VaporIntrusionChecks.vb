@@ -177,8 +177,8 @@ Partial Public Class WELVORAHandler
             Case "analysis_date" 'ERR08, ERR64
                 ' ERR08 and ERR64 use the samples-to-test-results relation to reach the parent
                 ' sample row.
-                ERR08(e, e.Column.ColumnName, _samplesToTestResults)
-                ERR64(e, _samplesToTestResults)
+                ERR08(e, e.Column.ColumnName, viSamplesToTestResults)
+                ERR64(e, viSamplesToTestResults)
             Case "analysis_location", "lab_name_code", "qc_level", "lab_sample_id", _
                 "lab_matrix_code", "dilution_factor" 'ERR25
                 ERR25(e)
@@ -228,7 +228,7 @@ Partial Public Class WELVORAHandler
                 ERR02(e)
                 ERR61(e)
             Case "prep_date" ' ERR64, ERR73, ERR530
-                ERR64(e, _samplesToTestResults)
+                ERR64(e, viSamplesToTestResults)
                 ERR73(e)
                 ERR530(e)
             Case "prep_method" ' ERR73, ERR530
@@ -259,7 +259,7 @@ Partial Public Class WELVORAHandler
             Case "sys_sample_code" 'ERR14, ERR55, ERR64
                 ERR14(e)
                 ERR55(e)
-                ERR64(e, _samplesToTestResults)
+                ERR64(e, viSamplesToTestResults)
             Case "tic_retention_time" 'ERR18, ERR710
                 ERR18(e)
                 ERR710(e)

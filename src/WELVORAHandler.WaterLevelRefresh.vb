@@ -26,8 +26,7 @@ Partial Public Class WELVORAHandler : Inherits EarthSoft.EDP.EddCustomHandler
 
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("water_level_elev"))
 
-            ' VB member names ignore case, so AfterCellUPdate binds to AfterCellUpdate.
-            edp.AfterCellUPdate(sender, e.Cell.Row.Cells.Item("measurement_method"))
+            edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("measurement_method"))
 
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("dry_indicator_yn"))
 
@@ -47,7 +46,7 @@ Partial Public Class WELVORAHandler : Inherits EarthSoft.EDP.EddCustomHandler
         ElseIf (colkey = "measurement_method") Then
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("dry_indicator_yn"))
 
-            edp.AfterCellUPdate(sender, e.Cell.Row.Cells.Item("water_level_depth"))
+            edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("water_level_depth"))
 
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells.Item("remark"))
 

@@ -60,8 +60,8 @@ Partial Public Class WELVORAHandler
     ''' The relation between samples and test results. Err4 needs at least one child row for each
     ''' sample.
     ''' </summary>
-    Private Smp_TrsQc As EddRelation
-    Private _samplesToTestResults As EddRelation
+    Private samplesToTestResults As EddRelation
+    Private viSamplesToTestResults As EddRelation
 
     Private Well_Location As EddRelation
     Private BasicWell_Location As EddRelation
@@ -170,7 +170,7 @@ Partial Public Class WELVORAHandler
     Private _ButtonClicked As Boolean = False
     Private companyCodes As Dictionary(Of String, String) = New Dictionary(Of String, String)
     Private foundCase As Boolean = False
-    Private IsUpperOrLower As String = String.Empty
+    Private dipOrElevationCase As String = String.Empty
 
     Dim OpenDialog As Object
     Private x As Object
