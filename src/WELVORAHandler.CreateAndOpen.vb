@@ -402,7 +402,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add code for Sample Delivery Groups here (9)"
+#Region " Sample Delivery Groups "
 
     Public Function Populate_dt_sdg(ByVal eddRow As DataRow) As Boolean
         Return Not eddRow.IsNull("sample_delivery_group")
@@ -410,10 +410,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add code for Sample Matrix Methods here (13)"
-#End Region
-
-#Region " Add code for Protocols for QAQC Analyses here (11)"
+#Region " Open Files "
 
     ''' <summary>
     ''' The dialog is late-bound. The RTF filter is appended to the filter already on it.
@@ -458,7 +455,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add code for Sample Collection Procedures here (12)"
+#Region " Sample Collection Procedures "
 
     Public Function Populate_dt_collect_proc(ByVal eddRow As DataRow) As Boolean
         Return Not eddRow.IsNull("coll_proc_code")
@@ -466,10 +463,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add code for Facilities here (4)"
-#End Region
-
-#Region " Add code for Sub-Units here (23)"
+#Region " Sub-Units "
 
     ''' <summary>
     ''' Queries the database on every call, scoped to the current facility.
@@ -487,11 +481,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add Code for Sample Locations here (15)"
-
-#End Region
-
-#Region " Add code for Samples here (25)"
+#Region " Samples "
 
     ''' <summary>
     ''' dbSamples holds only samples known to exist. Rows.Find needs a primary key on
@@ -521,15 +511,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add Code Here for Storage Locations (1)"
-
-#End Region
-
-#Region " Add Code for Samplers here (5)"
-
-#End Region
-
-#Region " Add Code for Sample Tasks here (7)"
+#Region " Sample Tasks "
 
     ''' <summary>
     ''' A null task code counts as not new, so no task is created for it. Only existing tasks are
@@ -559,7 +541,7 @@ Public Partial Class WELVORAHandler
 
 #End Region
 
-#Region " Add Code for COC here "
+#Region " COC "
 
     Private Class BoundingBox
         Public northing_min As Double

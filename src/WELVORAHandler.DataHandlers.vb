@@ -418,13 +418,13 @@ Partial Public Class WELVORAHandler
                 ERR81(e)
             Case "remark_1"
                 ERR09(e)
-                ERR09a(e) '10.0.0.31-Category1review  
+                ERR09a(e)
                 ERR17(e)
             Case "surf_elev"
                 ERR10(e)
                 ERR06A(e)
                 ERR154(e)
-                ERR09a(e) '10.0.0.31-Category1review
+                ERR09a(e)
             Case "sys_loc_code"
                 ERR55(e)
                 ERR151(e)

@@ -5,7 +5,7 @@ Imports Xunit
 
 Public Class CheckTests
 
-    ' Job 1: the format loads, the handler binds every section and its checks are hooked; with
+    ' The format loads, the handler binds every section and its checks are hooked; with
     ' no database the wqx reference values stay.
     <Fact>
     Public Sub LoadFormat()
@@ -20,7 +20,7 @@ Public Class CheckTests
         Assert.Empty(Codes(sample, "sample_type_code"))
     End Sub
 
-    ' Job 2: text, csv, zip, xml and workbook files open through the handler; Access databases
+    ' Text, csv, zip, xml and workbook files open through the handler; Access databases
     ' cannot be read here.
     <Fact>
     Public Sub OpenFiles()
@@ -43,7 +43,7 @@ Public Class CheckTests
         Assert.False(efd.CustomHandler.Open("edd.mdb", efd))
     End Sub
 
-    ' Job 2: the load enters the cells of the rows it adds, so load-time rules run (datum codes
+    ' The load enters the cells of the rows it adds, so load-time rules run (datum codes
     ' padded); a row whose key is given twice and a missing file are reported and the rest loads.
     <Fact>
     Public Sub LoadAsTheProcessorDoes()
@@ -57,7 +57,7 @@ Public Class CheckTests
         Assert.NotEmpty(efd.ErrorList)
     End Sub
 
-    ' Job 3: a refused data provider is flagged and cleared when mended; the county fills the
+    ' A refused data provider is flagged and cleared when mended; the county fills the
     ' state; comment rows are not checked; data provider and task rows tie the sections' codes to
     ' them, and deleting the last one unties them.
     <Fact>
@@ -84,7 +84,7 @@ Public Class CheckTests
         Assert.False(efd.Relations.Contains("FK_task_code_Location_v5_task_code"))
     End Sub
 
-    ' Job 4: easting/northing in SP NAD 83 DE 0700 give latitude/longitude and back (checked
+    ' Easting/northing in SP NAD 83 DE 0700 give latitude/longitude and back (checked
     ' against a transverse Mercator computed apart); an unknown system converts nothing.
     <Fact>
     Public Sub ConvertCoordinates()
@@ -108,7 +108,7 @@ Public Class CheckTests
         Assert.True(row.IsNull("latitude"))
     End Sub
 
-    ' Job 5: a PZMTR location needs a well row; adding the well clears the error, also after
+    ' A PZMTR location needs a well row; adding the well clears the error, also after
     ' an accepted location was deleted. A diameter without its unit is flagged.
     <Fact>
     Public Sub WellAndGeologyChecks()
@@ -126,7 +126,7 @@ Public Class CheckTests
         Assert.NotEmpty(Codes(segment, "diameter_unit"))
     End Sub
 
-    ' Job 6: a sample with no result, a sample whose location is nowhere, a result value
+    ' A sample with no result, a sample whose location is nowhere, a result value
     ' without its unit, and a parent sample a field duplicate needs.
     <Fact>
     Public Sub SampleAndResultChecks()
@@ -144,7 +144,7 @@ Public Class CheckTests
         Assert.Contains(EddErrors.Err65, Codes(results(0), "sys_sample_code"))
     End Sub
 
-    ' Job 7: a water level that was not measured must have no depth and a remark.
+    ' A water level that was not measured must have no depth and a remark.
     <Fact>
     Public Sub WaterLevelChecks()
         Dim row As DataRow = LoadData("WaterLevel_v5.txt").Tables("WaterLevel_v5").Rows(0)
@@ -154,7 +154,7 @@ Public Class CheckTests
         Assert.Empty(Codes(row, "remark"))
     End Sub
 
-    ' Job 8: a vapour intrusion sample with a tracer test needs the seal, an air sample its
+    ' A vapour intrusion sample with a tracer test needs the seal, an air sample its
     ' duration; a result analysed before its VI sample was taken conflicts (no Sample_v5 rows);
     ' a chemical name fills the missing CAS number.
     <Fact>

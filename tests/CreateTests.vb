@@ -2,7 +2,7 @@ Imports EarthSoft.EDP
 Imports Xunit
 
 ''' <summary>
-''' Job 12: the create step as the processor runs it, against the database replacement.
+''' The create step as the processor runs it, against the database replacement.
 ''' </summary>
 Public Class CreateTests
     Implements IDisposable

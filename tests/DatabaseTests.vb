@@ -27,7 +27,7 @@ Public Class DatabaseTests
         _db.ExecuteScalar("delete from dt_facility; delete from dt_sample; delete from dt_location; delete from dt_task; delete from rt_company")
     End Sub
 
-    ' Job 1 with a database: Restricted mode reloads dt_facility; wqx rows leave the lookups.
+    ' With a database: Restricted mode reloads dt_facility; wqx rows leave the lookups.
     <Fact>
     Public Sub AddDataHandlersWithDatabase()
         Dim efd As EddFormatDefinition = Program.Load()
@@ -64,7 +64,7 @@ Public Class DatabaseTests
         Next
     End Sub
 
-    ' Job 12 with a database: a stored task is not new, another is; the company type comes from
+    ' With a database: a stored task is not new, another is; the company type comes from
     ' rt_company, else CONSULTANT.
     <Fact>
     Public Sub CreateLookups()

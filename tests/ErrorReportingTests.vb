@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class ErrorReportingTests
 
-    ' Job 9: the handler's texts, the base text for a code it has no Case for, and the Err
+    ' The handler's texts, the base text for a code it has no Case for, and the Err
     ' setter's warnings.
     <Fact>
     Public Sub ErrorMessageAndSeverities()

@@ -4,7 +4,7 @@ Imports Xunit
 
 Public Class GridTests
 
-    ' Job 10: an edit re-checks the cells that depend on it, in TestResultQC_v5 and Sample_v5.
+    ' An edit re-checks the cells that depend on it, in TestResultQC_v5 and Sample_v5.
     <Fact>
     Public Sub EditRefreshesDependentCells()
         Dim efd As EddFormatDefinition = LoadData("Location_v5.txt", "Sample_v5.txt", "TestResultQC_v5.txt")
@@ -34,7 +34,7 @@ Public Class GridTests
         Assert.Equal({"northing", "remark_1", "longitude", "latitude", "alt_coord_type_code", "alt_identifier"}, grids.Updated)
     End Sub
 
-    ' Job 11: a file picked in the dialog fills file_type (from the lookup, or the extension
+    ' A file picked in the dialog fills file_type (from the lookup, or the extension
     ' without a match), file_date and the content marker; a cancelled dialog changes nothing; a
     ' file gone before the fields are filled clears them.
     <Fact>

@@ -5,7 +5,7 @@ Imports Infragistics.Win.UltraWinGrid
 Imports Xunit
 
 ''' <summary>
-''' Jobs 13 to 15: the sign dialog driven as a user drives it; its file dialog and message boxes
+''' The sign dialog driven as a user drives it; its file dialog and message boxes
 ''' are answered by xdotool.
 ''' </summary>
 Public Class SignSubmitTests
@@ -48,7 +48,7 @@ Public Class SignSubmitTests
         End While
     End Sub
 
-    ' Job 13: Save writes a signed zip the zip loader reads back; with no user name it stops
+    ' Save writes a signed zip the zip loader reads back; with no user name it stops
     ' and writes nothing; a saved password comes back the next time and signs as before.
     <Fact>
     Public Sub SignAndSave()
@@ -88,7 +88,7 @@ Public Class SignSubmitTests
         End Using
     End Function
 
-    ' Job 14: a known user's EDD goes in 4096-byte chunks and is stored whole; an unknown user
+    ' A known user's EDD goes in 4096-byte chunks and is stored whole; an unknown user
     ' is refused and nothing is stored.
     <Fact>
     Public Sub Submit()
@@ -122,7 +122,7 @@ Public Class SignSubmitTests
         End Try
     End Sub
 
-    ' Job 15: the programs come from dt_facility; a program shows only its facilities, and a
+    ' The programs come from dt_facility; a program shows only its facilities, and a
     ' facility not under the new program is cleared.
     <Fact>
     Public Sub ProgramAndFacility()
