@@ -502,7 +502,7 @@ Public Partial Class WELVORAHandler
 
         _formatDefinition.Package.Connection.Fill(ds, "dt_sample", New SafeSqlString(sampleQuery))
         If ds.Tables("dt_sample").Rows.Count > 0 Then
-            dbSamples.Rows.Add(New Object() {sampleCode.ToString, ds.Tables("dt_sample").Rows(0)("sample_date")})
+            dbSamples.Rows.Add(New Object() {sampleCode, ds.Tables("dt_sample").Rows(0)("sample_date")})
             Return False
         Else
             Return True
@@ -641,7 +641,7 @@ Public Partial Class WELVORAHandler
                         ' inserts the sampler argument, never a value taken from the rows.
                         For Each f As DataRow In FieldSample.Rows
                             If String.IsNullOrEmpty(sampler) = False Then
-                                COCId = COCId.ToUpper.Replace("{SAMPLER}", sampler.ToString)
+                                COCId = COCId.ToUpper.Replace("{SAMPLER}", sampler)
                                 Exit For
                             End If
                         Next

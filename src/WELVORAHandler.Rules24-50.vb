@@ -224,7 +224,7 @@ Partial Public Class WELVORAHandler
         ' A non-empty value that is neither a number nor "other" gets error 74. Double.TryParse
         ' uses the current culture, so "1,5" is accepted or rejected depending on the machine's
         ' decimal separator.
-        If Not String.IsNullOrEmpty(resultValue) AndAlso Not Double.TryParse(resultValue, parsedValue) AndAlso Not resultValue.ToString().ToLower().Equals("other") Then
+        If Not String.IsNullOrEmpty(resultValue) AndAlso Not Double.TryParse(resultValue, parsedValue) AndAlso Not resultValue.ToLower().Equals("other") Then
             MyBase.AddError(e.Row, row.Table.Columns("result_value"), CType(74, EddErrors))
         Else
             MyBase.RemoveError(e.Row, row.Table.Columns("result_value"), CType(74, EddErrors))
