@@ -80,18 +80,17 @@ Partial Public Class WELVORAHandler
     End Sub
 
     Public Function GetMemberCode(eddRow As DataRow)
-        Dim row As DataRow = eddRow
-        If row("member_type").ToString().ToLower() = "facility_id" Then
+        If eddRow("member_type").ToString().ToLower() = "facility_id" Then
             ' A facility_id member keeps its code only if that code exists in the package's
             ' dt_facility. Otherwise it becomes DBNull.
-            Dim facility As DataRow() = _formatDefinition.package.Tables("dt_facility").Select(String.Format("facility_code = '{0}'", row("member_code").ToString().Replace("'", "''")))
+            Dim facility As DataRow() = _formatDefinition.package.Tables("dt_facility").Select(String.Format("facility_code = '{0}'", eddRow("member_code").ToString().Replace("'", "''")))
             If facility.Length > 0 Then
                 Return facility(0)("facility_code")
             Else
                 Return DBNull.Value
             End If
         Else
-            Return row("member_code")
+            Return eddRow("member_code")
         End If
     End Function
     Public Function GetSampleId(ByVal eddrow As DataRow, ByVal targetRow As DataRow) As Integer

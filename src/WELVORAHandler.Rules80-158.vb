@@ -377,8 +377,8 @@ Partial Public Class WELVORAHandler
                             ' A synthetic change on the location's loc_type column, so the
                             ' recursive call re-evaluates that location row rather than the well
                             ' row that triggered it.
-                            Dim c = New DataColumnChangeEventArgs(dr, Location.Columns("loc_type"), dr.Item("loc_type"))
-                            ERR151(c)
+                            Dim locationChange = New DataColumnChangeEventArgs(dr, Location.Columns("loc_type"), dr.Item("loc_type"))
+                            ERR151(locationChange)
                         End If
                     End If
                 End If
@@ -410,8 +410,8 @@ Partial Public Class WELVORAHandler
                     If Not .IsNull("sys_loc_code") Then
                         Dim dr = Location.Rows.Find(locCode)
                         If dr IsNot Nothing Then
-                            Dim c = New DataColumnChangeEventArgs(dr, Location.Columns("loc_type"), dr.Item("loc_type"))
-                            ERR151(c)
+                            Dim locationChange = New DataColumnChangeEventArgs(dr, Location.Columns("loc_type"), dr.Item("loc_type"))
+                            ERR151(locationChange)
                         End If
                     End If
                 End If
